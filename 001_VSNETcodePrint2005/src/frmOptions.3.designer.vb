@@ -1,0 +1,72 @@
+Partial Class frmOptions
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents txtXMLNotice As System.Windows.Forms.TextBox
+    Friend WithEvents optXMLIndentStyleNone As System.Windows.Forms.RadioButton
+    Friend WithEvents optXMLIndentStyleBlock As System.Windows.Forms.RadioButton
+    Friend WithEvents optXMLIndentStyleSmart As System.Windows.Forms.RadioButton
+    Friend WithEvents lblXMLIndentSize As System.Windows.Forms.Label
+    Friend WithEvents txtXMLIndentSize As System.Windows.Forms.NumericUpDown
+    Friend WithEvents txtXMLTabSize As System.Windows.Forms.NumericUpDown
+    Friend WithEvents lblXMLTabSize As System.Windows.Forms.Label
+    Friend WithEvents chkXMLFormatSourceCode As System.Windows.Forms.CheckBox
+    Friend WithEvents tbMain_HTML_Indenting As System.Windows.Forms.TabPage
+    Friend WithEvents grpHTMLIndenting As System.Windows.Forms.GroupBox
+    Friend WithEvents grpHTMLIndentSettings As System.Windows.Forms.GroupBox
+    Friend WithEvents txtHTMLNotice As System.Windows.Forms.TextBox
+    Friend WithEvents optHTMLIndentStyleNone As System.Windows.Forms.RadioButton
+    Friend WithEvents optHTMLIndentStyleBlock As System.Windows.Forms.RadioButton
+    Friend WithEvents optHTMLIndentStyleSmart As System.Windows.Forms.RadioButton
+    Friend WithEvents lblHTMLIndentSize As System.Windows.Forms.Label
+    Friend WithEvents txtHTMLIndentSize As System.Windows.Forms.NumericUpDown
+    Friend WithEvents txtHTMLTabSize As System.Windows.Forms.NumericUpDown
+    Friend WithEvents lblHTMLTabsize As System.Windows.Forms.Label
+    Friend WithEvents chkHTMLFormatSourceCode As System.Windows.Forms.CheckBox
+    Friend WithEvents tbMain_HeaderFooter As System.Windows.Forms.TabPage
+    Friend WithEvents fraHeader As System.Windows.Forms.GroupBox
+    Friend WithEvents lblHeaderNotice As System.Windows.Forms.Label
+    Friend WithEvents fraFooter As System.Windows.Forms.GroupBox
+    Friend WithEvents cmbFooterCentre As System.Windows.Forms.ComboBox
+    Friend WithEvents cmbFooterLeft As System.Windows.Forms.ComboBox
+    Friend WithEvents cmbFooterRight As System.Windows.Forms.ComboBox
+    Friend WithEvents lblCenterFooter As System.Windows.Forms.Label
+    Friend WithEvents lblLeftFooter As System.Windows.Forms.Label
+    Friend WithEvents lblRightFotter As System.Windows.Forms.Label
+    Friend WithEvents cmbHeaderCentre As System.Windows.Forms.ComboBox
+    Friend WithEvents cmbHeaderRight As System.Windows.Forms.ComboBox
+    Friend WithEvents cmbHeaderLeft As System.Windows.Forms.ComboBox
+    Friend WithEvents lblRightHeader As System.Windows.Forms.Label
+    Friend WithEvents lblCenterHeader As System.Windows.Forms.Label
+    Friend WithEvents lblLeftHeader As System.Windows.Forms.Label
+    Friend WithEvents tbMain_Bitmaps As System.Windows.Forms.TabPage
+    Friend WithEvents fraBitmaps As System.Windows.Forms.GroupBox
+    Friend WithEvents lblAlignment As System.Windows.Forms.Label
+    Friend WithEvents tbAlignment As System.Windows.Forms.ToolBar
+    Friend WithEvents tbLeftAlignBitmap As System.Windows.Forms.ToolBarButton
+    Friend WithEvents tbCenterAlignBitmap As System.Windows.Forms.ToolBarButton
+    Friend WithEvents tbRightAlignBitmap As System.Windows.Forms.ToolBarButton
+    Friend WithEvents cboBmFileExtensions As System.Windows.Forms.ComboBox
+    Friend WithEvents cmdbmFormBitmapDirectory As System.Windows.Forms.Button
+    Friend WithEvents txtbmformbitmapsdirectory As System.Windows.Forms.TextBox
+    Friend WithEvents chkbmIncludeFormBitmaps As System.Windows.Forms.CheckBox
+    Friend WithEvents lblBitmapsExtension As System.Windows.Forms.Label
+    Friend WithEvents lblBitmapsDirectory As System.Windows.Forms.Label
+    Friend WithEvents tbMain_CSharp_Indenting As System.Windows.Forms.TabPage
+    Friend WithEvents grpCSharpIndenting As System.Windows.Forms.GroupBox
+    Friend WithEvents grpCSharpIndentSettings As System.Windows.Forms.GroupBox
+    Friend WithEvents txtCSharpNotice As System.Windows.Forms.TextBox
+    Friend WithEvents optCSharpIndentStyleNone As System.Windows.Forms.RadioButton
+    Friend WithEvents optCSharpIndentStyleBlock As System.Windows.Forms.RadioButton
+    Friend WithEvents optCSharpIndentStyleSmart As System.Windows.Forms.RadioButton
+    Friend WithEvents lblCSharpIndentSize As System.Windows.Forms.Label
+    Friend WithEvents txtCSharpIndentSize As System.Windows.Forms.NumericUpDown
+    Friend WithEvents txtCSharpTabSize As System.Windows.Forms.NumericUpDown
+    Friend WithEvents lblCSharpTabsize As System.Windows.Forms.Label
+    Friend WithEvents chkCSharpFormatSourceCode As System.Windows.Forms.CheckBox
+    Friend WithEvents tbMain_Dividers As System.Windows.Forms.TabPage
+    Friend WithEvents grpDividers As System.Windows.Forms.GroupBox
+    Friend WithEvents lblDividerFor As System.Windows.Forms.Label
+    Friend WithEvents rbtnDividerLine As System.Windows.Forms.RadioButton
+
+
+End Class
