@@ -348,6 +348,8 @@ Friend Module Main
     Friend Function getChor() As String()
         Return New String() {}
     End Function
+    Friend g_objCodeProcessor As New clsCodeProcessor
+    Friend g_objKeywords As New clsKeywords
 #End Region
 
 #Region "Helpers"

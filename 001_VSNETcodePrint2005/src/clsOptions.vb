@@ -440,8 +440,8 @@ Class clsOptions
                         Try
 
                             ' Clears ReadOnly and other attributes so Save can overwrite the file.
-                            System.IO.File.SetAttributes(getDataFilesPath() & "\Options.xml", FileAttributes.Normal)
-                            g_xmlOptions.Save(getDataFilesPath() & "\Options.xml")
+                            System.IO.File.SetAttributes(getDataFilesPath() & "\options.xml", FileAttributes.Normal)
+                            g_xmlOptions.Save(getDataFilesPath() & "\options.xml")
 
                         Catch ex As Exception
 
@@ -454,7 +454,7 @@ Class clsOptions
 
                     If RetryCount > 10 Then
 
-                        MsgBox("Failure to save options. Please check that file '" & getDataFilesPath() & "\Options.xml' exists and has write access", MsgBoxStyle.Critical)
+                        MsgBox("Failure to save options. Please check that file '" & getDataFilesPath() & "\options.xml' exists and has write access", MsgBoxStyle.Critical)
 
                     End If
 
@@ -1392,6 +1392,11 @@ Class clsOptions
                     End If
                     'END 1555347
                     g_objOptions.Printer.PaperSize = CType(LoadOption(Key, "PaperSize", PaperKind.A3, 0, 255), PaperKind)
+                    ' SaveOptions writes these four, so they are read back here.
+                    g_objOptions.Printer.LineSpacing = LoadOption(Key, "LineSpacing", 100)
+                    g_objOptions.Printer.PaperBin = LoadOption(Key, "PaperBin", 0)
+                    g_objOptions.Printer.PrintQuality = CType(LoadOption(Key, "PrintQuality", CInt(PrinterResolutionKind.High)), PrinterResolutionKind)
+                    g_objOptions.Printer.ScaleOutput = LoadOption(Key, "ScaleOutput", False)
                 End With
                 ' leave as is the registration information on options reset
                 If RestoreRegistration Then

@@ -98,19 +98,34 @@ Namespace C1.C1Preview
 
         ''' <summary>Paints page pageIndex (0-based) in points from the Graphics' origin.</summary>
         Public Sub Draw(ByVal g As Graphics, ByVal pageIndex As Integer)
-            DrawPage(g, pageIndex, 0, 0)
+            DrawPage(g, pageIndex, 0, 0, 0)
         End Sub
 
-        Friend Sub DrawPage(ByVal g As Graphics, ByVal pageIndex As Integer, ByVal offsetX As Single, ByVal offsetY As Single)
+        Friend Shared ReadOnly OnMono As Boolean = Type.GetType("Mono.Runtime") IsNot Nothing
+
+        ''' <summary>
+        ''' pixelsPerInch: 0 = the Graphics' DpiX/DpiY; -1 = the device's own unit is the point
+        ''' (Mono's printer surfaces, where libgdiplus draws text right only with PageUnit Point and
+        ''' no scaling); otherwise that many device pixels per inch (Mono's preview pages are
+        ''' bitmaps of one pixel per 1/100 inch while reporting 96 dpi).
+        ''' </summary>
+        Friend Sub DrawPage(ByVal g As Graphics, ByVal pageIndex As Integer, ByVal offsetX As Single, ByVal offsetY As Single, ByVal pixelsPerInch As Single)
             If pageIndex < 0 OrElse pageIndex >= m_Pages.Count Then Return
             Dim pg As Page = m_Pages(pageIndex)
             Dim oldUnit As GraphicsUnit = g.PageUnit
             Dim oldScale As Single = g.PageScale
             Dim state As Drawing2D.GraphicsState = g.Save()
             ' World units are points: Pixel page unit scaled by the device resolution.
-            g.PageUnit = GraphicsUnit.Pixel
             g.PageScale = 1
-            g.ScaleTransform(g.DpiX / 72.0F, g.DpiY / 72.0F)
+            If pixelsPerInch < 0 Then
+                g.PageUnit = GraphicsUnit.Point
+            ElseIf pixelsPerInch > 0 Then
+                g.PageUnit = GraphicsUnit.Pixel
+                g.ScaleTransform(pixelsPerInch / 72.0F, pixelsPerInch / 72.0F)
+            Else
+                g.PageUnit = GraphicsUnit.Pixel
+                g.ScaleTransform(g.DpiX / 72.0F, g.DpiY / 72.0F)
+            End If
             If offsetX <> 0 OrElse offsetY <> 0 Then g.TranslateTransform(offsetX, offsetY)
             Dim wm As Image = m_PageLayout.Watermark
             If wm IsNot Nothing AndAlso wm.Width > 0 AndAlso wm.Height > 0 Then
@@ -349,8 +364,16 @@ Namespace C1.C1Preview
         Private Sub Apply(ByVal ps As PageSettings, ByVal pageIndex As Integer)
             Dim landscape As Boolean = m_Doc.PageLayout.PageSettings.Landscape
             If pageIndex < m_Doc.Pages.Count Then landscape = m_Doc.Pages(pageIndex).Landscape
-            ps.Landscape = landscape
-            ps.PaperSize = FindPaperSize(ps)
+            If C1PrintDocument.OnMono AndAlso m_ForPreview Then
+                ' Mono's preview ignores Landscape: it gets a paper of the turned size instead.
+                Dim pts As SizeF = m_Doc.PaperPoints()
+                Dim w As Integer = CInt(pts.Width / 0.72F), h As Integer = CInt(pts.Height / 0.72F)
+                ps.Landscape = False
+                ps.PaperSize = New PaperSize(m_Doc.PageLayout.PageSettings.PaperKind.ToString(), If(landscape, h, w), If(landscape, w, h))
+            Else
+                ps.Landscape = landscape
+                ps.PaperSize = FindPaperSize(ps)
+            End If
             Dim s As DocumentPageSettings = m_Doc.PageLayout.PageSettings
             ps.Margins = New Margins(Hundredths(s.LeftMargin), Hundredths(s.RightMargin), Hundredths(s.TopMargin), Hundredths(s.BottomMargin))
         End Sub
@@ -399,7 +422,9 @@ Namespace C1.C1Preview
                 dx = -e.PageSettings.HardMarginX * 0.72F
                 dy = -e.PageSettings.HardMarginY * 0.72F
             End If
-            m_Doc.DrawPage(e.Graphics, m_Next, dx, dy)
+            Dim ppi As Single = 0
+            If C1PrintDocument.OnMono Then ppi = If(m_ForPreview, 100.0F, -1.0F)
+            m_Doc.DrawPage(e.Graphics, m_Next, dx, dy, ppi)
             m_Next += 1
             e.HasMorePages = m_Next < m_Doc.Pages.Count
         End Sub

@@ -161,11 +161,14 @@ Namespace S1PrintPreviewControl
         ''' <summary>Not used by this stand-in (there is no outline panel); kept for callers.</summary>
         Public Property NavigationPanel As Boolean
 
+        Private m_ShowToolBars As Boolean = True
+
         Public Property ShowToolBars As Boolean
             Get
-                Return m_Tools.Visible
+                Return m_ShowToolBars
             End Get
             Set(ByVal value As Boolean)
+                m_ShowToolBars = value
                 m_Tools.Visible = value
             End Set
         End Property
@@ -180,20 +183,24 @@ Namespace S1PrintPreviewControl
             End Set
         End Property
 
-        ''' <summary>The document shown; never Nothing. Setting it shows it.</summary>
+        ''' <summary>The document shown; never Nothing. Setting it shows it (generated first if it never was).</summary>
         Public Property Document As S1PrintDocument
             Get
                 Return m_Document
             End Get
             Set(ByVal value As S1PrintDocument)
                 m_Document = If(value, New S1PrintDocument())
-                RefreshPreview()
+                ShowDocument(False)
             End Set
         End Property
 
-        ''' <summary>Shows the document's pages (generating them first if it never was).</summary>
+        ''' <summary>Generates the document again and shows its pages.</summary>
         Public Sub RefreshPreview()
-            If Not m_Document.Generated Then m_Document.Generate()
+            ShowDocument(True)
+        End Sub
+
+        Private Sub ShowDocument(ByVal regenerate As Boolean)
+            If regenerate OrElse Not m_Document.Generated Then m_Document.Generate()
             Dim pd As New PagePrintDocument(m_Document, True)
             pd.ApplyDefaults()
             Dim old As PrintDocument = m_Preview.Document
@@ -244,7 +251,7 @@ Namespace S1PrintPreviewControl
                         End Using
                     Catch
                     End Try
-                    Dim available As Integer = m_Preview.ClientSize.Width - 30
+                    Dim available As Integer = m_Preview.ClientSize.Width - 50
                     If available > 50 Then m_Preview.Zoom = available / (pageWidthPt / 72.0F * dpi)
                 Case Else
                     m_Preview.AutoZoom = False

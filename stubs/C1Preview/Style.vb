@@ -118,7 +118,8 @@ Namespace C1.C1Preview
             End Get
             Set(ByVal value As Font)
                 If value Is Nothing Then Return
-                FontName = value.Name
+                ' OriginalFontName is the name asked for; Name may be a substitute (Mono, missing fonts).
+                FontName = If(String.IsNullOrEmpty(value.OriginalFontName), value.Name, value.OriginalFontName)
                 FontSize = value.SizeInPoints
                 FontBold = value.Bold
                 FontItalic = value.Italic
