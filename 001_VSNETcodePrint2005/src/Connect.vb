@@ -596,7 +596,7 @@ Public Class Connect
                     With g_imgOutlines
                         .ImageSize = New System.Drawing.Size(11, 11)
                         .ColorDepth = ColorDepth.Depth8Bit
-                        g_imgOutlines.Images.Add(System.Drawing.Image.FromFile(getAddinPath() & "\img\OutlinePlus.gif", True))
+                        g_imgOutlines.Images.Add(System.Drawing.Image.FromFile(System.IO.Path.Combine(getAddinPath(), "img", "OutlinePlus.gif"), True))
                     End With
 
                     ' Tracing is turned on only when the stored level is exactly "1". Before

@@ -312,7 +312,7 @@ Friend Module Main
     Friend g_objAddIn As EnvDTE.AddIn
     Friend g_objToolbar As Microsoft.VisualStudio.CommandBars.CommandBar
     Friend g_wndCustomSelection As EnvDTE.Window
-    Friend g_frmOptions As Object
+    Friend g_frmOptions As frmOptions
 
     Friend g_CurrentSolution As EnvDTE.Solution
     Friend g_CurrentProject As EnvDTE.Project
@@ -409,7 +409,7 @@ Friend Module Main
     ''' <summary>An HTML colour string ("#FF0000", "Red") or an IDE OLE colour number.</summary>
     Friend Function TranslateColor(ByVal ColorText As String) As Color
         If ColorText Is Nothing OrElse ColorText.Trim = "" Then Return Color.Black
-        If IsNumeric(ColorText) Then Return cStdOle.ConvertFrom_OleColor(CUInt(ColorText))
+        If IsNumeric(ColorText) Then Return ColorTranslator.FromOle(CInt(CUInt(ColorText) And &HFFFFFF))
         Return ColorTranslator.FromHtml(ColorText.Trim)
     End Function
 
@@ -483,6 +483,33 @@ Friend Module Main
 
     Friend Sub DoEvents()
         Application.DoEvents()
+    End Sub
+
+    ''' <summary>
+    ''' Opens the Custom Selection tool window, whose user control (ctlCustomSelection) the IDE
+    ''' creates from this assembly, and keeps it in g_wndCustomSelection; asked again, shows the
+    ''' same window. Its tree is read again when another solution is open.
+    ''' </summary>
+    Friend Sub ShowCustomSelectionWindow()
+        Const GUID_CUSTOM_SELECTION As String = "{B1859A97-A86B-41E3-A895-58080BBED4AC}"
+        Dim objControl As Object = Nothing
+        Dim objWindows As EnvDTE80.Windows2
+
+        Try
+            g_objTrace.SetContext("Main", "ShowCustomSelectionWindow", "")
+            If g_wndCustomSelection Is Nothing Then
+                objWindows = CType(g_Application.Windows, EnvDTE80.Windows2)
+                g_wndCustomSelection = objWindows.CreateToolWindow2(g_objAddIn, System.Reflection.Assembly.GetExecutingAssembly.Location, _
+                                                                    GetType(ctlCustomSelection).FullName, "VS.NETcodePrint Custom Selection", _
+                                                                    GUID_CUSTOM_SELECTION, objControl)
+            Else
+                objControl = g_wndCustomSelection.Object
+            End If
+            CType(objControl, ctlCustomSelection).ShowSolution()
+            g_wndCustomSelection.Visible = True
+        Catch ex As Exception
+            ShowError(ex, g_objTrace.Context)
+        End Try
     End Sub
 #End Region
 

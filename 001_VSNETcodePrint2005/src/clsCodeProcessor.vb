@@ -41,6 +41,8 @@ Friend Class clsCodeProcessor
     Private m_FilesOutput As New List(Of String)
     ''' <summary>The CSS mode a comment returns to.</summary>
     Private m_CssMode As enLexMode
+    ''' <summary>The cover sheet, table of contents, procedure index and watermark of the output.</summary>
+    Private m_Extras As New clsOutputExtras
 
     ''' <summary>When set, Export writes this file instead of asking with the save dialog.</summary>
     Friend ExportFileName As String = ""
@@ -70,6 +72,7 @@ Friend Class clsCodeProcessor
 
             NewDocument(New S1PrintDocument)
             g_CurrentSolution = g_objDTE.Solution
+            m_Extras.Begin(m_Document)
 
             If Selection IsNot Nothing Then
                 OutputCustomSelection(Selection)
@@ -79,6 +82,7 @@ Friend Class clsCodeProcessor
                         For Each objProject As Project In g_objDTE.Solution.Projects
                             OutputProject(objProject)
                         Next
+                        m_Extras.EndOf(enPrintProcedureIndex.pxa_END_OF_SOLUTION)
                     Case enPrintWhat.pwCurrentProject
                         Dim objProject As Project = CurrentProject()
                         If objProject Is Nothing Then
@@ -129,7 +133,8 @@ Friend Class clsCodeProcessor
                             OutputProjectDetails(objProject)
                         End If
                     Case enPrintWhat.pwCustomSelection
-                        sProblem = "Nothing is chosen for the custom selection."
+                        OutputCustomSelection(ctlCustomSelection.WindowSelection)
+                        If m_Document.Body.Children.Count = 0 Then sProblem = "Nothing is chosen for the custom selection."
                 End Select
             End If
 
@@ -141,12 +146,15 @@ Friend Class clsCodeProcessor
                 Exit Sub
             End If
 
+            Dim frm As frmPreview = Nothing
+            If OutputType = enOutputType.otPreview Then frm = New frmPreview
+            m_Extras.Finish(frm)
+
             m_Document.Generate()
             g_SomeOutputGenerated = True
 
             Select Case OutputType
                 Case enOutputType.otPreview
-                    Dim frm As New frmPreview
                     frm.Document = m_Document
                     frm.Show()
                 Case enOutputType.otPrint
@@ -252,6 +260,7 @@ Friend Class clsCodeProcessor
                 g_objOptions.Style(enSTYLES.PAGE_HEADER, False), 1, _
                 .Orientation = PageOrientationSettings.orLandscape, True)
         End With
+        m_Extras.AddFrontPages(m_Document)
         m_Document.Body.Children.Add(objCanvas)
         Return objCanvas
     End Function
@@ -365,6 +374,7 @@ Friend Class clsCodeProcessor
         For Each objItem As ProjectItem In objProject.ProjectItems
             OutputItemTree(objItem)
         Next
+        m_Extras.EndOf(enPrintProcedureIndex.pxa_END_OF_PROJECT)
     End Sub
 
     ''' <summary>An item the user named: a file is laid out as it is, a folder by its contents.</summary>
@@ -498,6 +508,7 @@ Friend Class clsCodeProcessor
         m_CssMode = enLexMode.LEX_NORMAL
 
         objCanvas = NewCanvas()
+        m_Extras.AnchorItem(objCanvas, objItem)
 
         For iLine = 1 To ToLine
             ' Earlier lines are read only for the constructs they leave open.
@@ -518,6 +529,7 @@ Friend Class clsCodeProcessor
 
             OutputLine(objCanvas, objTokens)
         Next
+        m_Extras.EndOf(enPrintProcedureIndex.pxa_END_OF_PROJECT_ITEM)
     End Sub
 
     ''' <summary>The lines of a file as the editor shows them.</summary>
@@ -603,11 +615,11 @@ Friend Class clsCodeProcessor
 
     ''' <summary>
     ''' The dividers before the elements starting on a line, and the line number reset at a
-    ''' procedure. This is where a table of contents entry or an index entry for the element
-    ''' would be anchored.
+    ''' procedure; each element is anchored first for its table of contents and index entries.
     ''' </summary>
     Private Sub OutputElementStarts(ByVal objCanvas As S1RenderCanvas, ByVal Elements As List(Of CodeElement))
         For Each objElement As CodeElement In Elements
+            m_Extras.AnchorElement(objCanvas, objElement)
             Select Case objElement.Kind
                 Case vsCMElement.vsCMElementNamespace
                     OutputDivider(objCanvas, enDividers.NAMESPACES)

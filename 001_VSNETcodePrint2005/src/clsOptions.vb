@@ -1497,8 +1497,7 @@ Class clsOptions
 #Region "Readonly Properties "
 
     ''' <summary>
-    ''' Getters return the value cached by LoadOptions. Setters write straight to the IDE without
-    ''' updating the cache, so a get after a set returns the old value until the next load.
+    ''' Getters return the value cached by LoadOptions. Setters write to the IDE and to the cache.
     ''' </summary>
     Friend Property BasicIndentStyle() As vsIndentStyle
 
@@ -1521,6 +1520,7 @@ Class clsOptions
         Set(ByVal value As vsIndentStyle)
 
             g_objDTE.Properties("TextEditor", "Basic").Item("IndentStyle").Value = value
+            _BasicIndentStyle = value
 
         End Set
 
@@ -1545,6 +1545,7 @@ Class clsOptions
         Set(ByVal value As Integer)
 
             g_objDTE.Properties("TextEditor", "Basic").Item("TabSize").Value = value
+            _BasicTabSize = value
 
         End Set
 
@@ -1569,6 +1570,7 @@ Class clsOptions
         Set(ByVal value As Integer)
 
             g_objDTE.Properties("TextEditor", "CSharp").Item("TabSize").Value = value
+            _CSharpTabSize = value
 
         End Set
 
@@ -1593,6 +1595,7 @@ Class clsOptions
         Set(ByVal value As Integer)
 
             g_objDTE.Properties("TextEditor", "Visual JSharp").Item("TabSize").Value = value
+            _JSharpTabSize = value
 
         End Set
 
@@ -1617,6 +1620,7 @@ Class clsOptions
         Set(ByVal value As Integer)
 
             g_objDTE.Properties("TextEditor", "HTML").Item("TabSize").Value = value
+            _HTMLTabSize = value
 
         End Set
 
@@ -1641,6 +1645,7 @@ Class clsOptions
         Set(ByVal value As Integer)
 
             g_objDTE.Properties("TextEditor", "XML").Item("TabSize").Value = value
+            _XMLTabSize = value
 
         End Set
 
@@ -1666,6 +1671,7 @@ Class clsOptions
         Set(ByVal value As Integer)
 
             g_objDTE.Properties("TextEditor", "CSS").Item("TabSize").Value = value
+            _CSSTabSize = value
 
         End Set
 
@@ -1690,6 +1696,7 @@ Class clsOptions
         Set(ByVal value As Integer)
 
             g_objDTE.Properties("TextEditor", "HTML").Item("IndentSize").Value = value
+            _HTMLIndentSize = value
 
         End Set
 
@@ -1714,6 +1721,7 @@ Class clsOptions
         Set(ByVal value As Integer)
 
             g_objDTE.Properties("TextEditor", "XML").Item("IndentSize").Value = value
+            _XMLIndentSize = value
 
         End Set
 
@@ -1738,6 +1746,7 @@ Class clsOptions
         Set(ByVal value As Integer)
 
             g_objDTE.Properties("TextEditor", "Basic").Item("IndentSize").Value = value
+            _BasicIndentSize = value
 
         End Set
 
@@ -1762,6 +1771,7 @@ Class clsOptions
         Set(ByVal value As Integer)
 
             g_objDTE.Properties("TextEditor", "CSharp").Item("IndentSize").Value = value
+            _CSharpIndentSize = value
 
         End Set
 
@@ -1786,6 +1796,7 @@ Class clsOptions
         Set(ByVal value As vsIndentStyle)
 
             g_objDTE.Properties("TextEditor", "CSharp").Item("IndentStyle").Value = value
+            _CSharpIndentStyle = value
 
         End Set
 
@@ -1810,6 +1821,7 @@ Class clsOptions
         Set(ByVal value As Integer)
 
             g_objDTE.Properties("TextEditor", "Visual JSharp").Item("IndentSize").Value = value
+            _JSharpIndentSize = value
 
         End Set
 
@@ -1834,6 +1846,7 @@ Class clsOptions
         Set(ByVal value As vsIndentStyle)
 
             g_objDTE.Properties("TextEditor", "Visual JSharp").Item("IndentStyle").Value = value
+            _JSharpIndentStyle = value
 
         End Set
 
@@ -1858,6 +1871,7 @@ Class clsOptions
         Set(ByVal value As vsIndentStyle)
 
             g_objDTE.Properties("TextEditor", "HTML").Item("IndentStyle").Value = value
+            _HTMLIndentStyle = value
 
         End Set
 
@@ -1882,6 +1896,7 @@ Class clsOptions
         Set(ByVal value As vsIndentStyle)
 
             g_objDTE.Properties("TextEditor", "XML").Item("IndentStyle").Value = value
+            _XMLIndentStyle = value
 
         End Set
 
@@ -1906,6 +1921,7 @@ Class clsOptions
         Set(ByVal value As Integer)
 
             g_objDTE.Properties("TextEditor", "CSS").Item("IndentSize").Value = value
+            _CSSIndentSize = value
 
         End Set
 
@@ -1930,6 +1946,7 @@ Class clsOptions
         Set(ByVal value As vsIndentStyle)
 
             g_objDTE.Properties("TextEditor", "CSS").Item("IndentStyle").Value = value
+            _CSSIndentStyle = value
 
         End Set
 

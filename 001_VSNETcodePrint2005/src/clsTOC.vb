@@ -328,8 +328,14 @@ Public Class clsTOC
                     'Properties are indexed by name and enclosing class
                     'because of overloading
                     myTocEntry = CType(m_tocEntries.Item(FullyQualifiedName), tocEntry)
+                    If Not myTocEntry Is Nothing Then
+                        myTocEntry.Render = True
+                    End If
                 ElseIf (TypeOf myCodeElement Is CodeInterface) Then
                     myTocEntry = CType(m_tocEntries.Item(FullyQualifiedName), tocEntry)
+                    If Not myTocEntry Is Nothing Then
+                        myTocEntry.Render = True
+                    End If
                 End If
             ElseIf Not ndx.ImageIndex = 9 Then
                 msg = "Processing a Namespace, Module or Class node"
@@ -372,15 +378,16 @@ Public Class clsTOC
                     NodeInfo.SelectForTOC = False
                     ndx.Tag = NodeInfo
                 Else
-                    ' A listed node marks only its direct parent. The parent was visited earlier,
-                    ' so this overrides its own result. A grandparent keeps whatever its own
-                    ' lookup decided.
-                    If Not ndx.Parent Is Nothing Then
-                        nodeNewSibling = ndx.Parent
+                    ' A listed node marks its parent and every node above it. They were visited
+                    ' earlier, so this overrides their own result: the second pass then reaches
+                    ' this node even below a class or folder that has no line of its own.
+                    nodeNewSibling = ndx.Parent
+                    While Not nodeNewSibling Is Nothing
                         NodeInfo = CType(nodeNewSibling.Tag, NodeTag)
                         NodeInfo.SelectForTOC = True
                         nodeNewSibling.Tag = NodeInfo
-                    End If
+                        nodeNewSibling = nodeNewSibling.Parent
+                    End While
                 End If
 
                 For Each nodepart In ndx.Nodes
@@ -442,9 +449,14 @@ Public Class clsTOC
                         End If
                         sb.Append("} ")
 
-                        m_TOC.AddItem(sb.ToString, myTocEntry.RenderedObject, IndentLevel)
-                        nOutlineIndex = nodeOutline.Children.Add(myTocEntry.Name, myTocEntry.RenderedObject)
-                        nodeOutline = nodeOutline.Children.Item(nOutlineIndex)
+                        ' A node marked only by a listed node below it (a class whose start was
+                        ' not laid out) has no entry: its line is left out and the nodes below it
+                        ' are listed under its parent's outline node.
+                        If Not myTocEntry Is Nothing Then
+                            m_TOC.AddItem(sb.ToString, myTocEntry.RenderedObject, IndentLevel)
+                            nOutlineIndex = nodeOutline.Children.Add(myTocEntry.Name, myTocEntry.RenderedObject)
+                            nodeOutline = nodeOutline.Children.Item(nOutlineIndex)
+                        End If
                     End If
                 End With
 
@@ -495,8 +507,9 @@ Public Class clsTOC
             Dim s As New tocEntry
             Dim SolutionDisplayName As String
 
-            Dim I As Integer = soln.FullName.LastIndexOf("\")
-            ' With no backslash in the solution's full name, the whole name is shown.
+            ' The name after the last backslash (or slash, as the paths of the stand-in IDE have),
+            ' without its extension. With neither in the full name, the whole name is shown.
+            Dim I As Integer = soln.FullName.LastIndexOfAny(New Char() {"\"c, "/"c})
             If I = -1 Then
                 SolutionDisplayName = soln.FullName
             Else

@@ -99,7 +99,7 @@ Partial Public Class frmOptions
                 For Each objItem In lstDividerFor.SelectedItems
                     ' The thickness is stored as the item's text for each selected divider, so one
                     ' change updates every selected entry.
-                    g_objOptions.Dividers.Item(objItem.getID).Line.Thickness = cboDividerLines.SelectedItem.ToString
+                    g_objOptions.Dividers(objItem.getID).Line.Thickness = cboDividerLines.SelectedItem.ToString
                 Next
 
                 'Only do this on the last line!  should be only one entry per call

@@ -47,35 +47,35 @@ Partial Public Class frmOptions
             If sender Is Me.optCSSIndentStyleNone Then
                 g_objOptions.CSSIndentStyle = EnvDTE.vsIndentStyle.vsIndentStyleNone
             ElseIf sender Is Me.optCSSIndentStyleBlock Then
-                g_objOptions.CSSIndentStyle = EnvDTE.vsIndentStyle.vsIndentStyleBlock
+                g_objOptions.CSSIndentStyle = EnvDTE.vsIndentStyle.vsIndentStyleDefault
             ElseIf sender Is Me.optCSSIndentStyleSmart Then
                 g_objOptions.CSSIndentStyle = EnvDTE.vsIndentStyle.vsIndentStyleSmart
 
             ElseIf sender Is Me.optHTMLIndentStyleNone Then
                 g_objOptions.HTMLIndentStyle = EnvDTE.vsIndentStyle.vsIndentStyleNone
             ElseIf sender Is Me.optHTMLIndentStyleBlock Then
-                g_objOptions.HTMLIndentStyle = EnvDTE.vsIndentStyle.vsIndentStyleBlock
+                g_objOptions.HTMLIndentStyle = EnvDTE.vsIndentStyle.vsIndentStyleDefault
             ElseIf sender Is Me.optHTMLIndentStyleSmart Then
                 g_objOptions.HTMLIndentStyle = EnvDTE.vsIndentStyle.vsIndentStyleSmart
 
             ElseIf sender Is Me.optBasicIndentStyleNone Then
                 g_objOptions.BasicIndentStyle = EnvDTE.vsIndentStyle.vsIndentStyleNone
             ElseIf sender Is Me.optBasicIndentStyleBlock Then
-                g_objOptions.BasicIndentStyle = EnvDTE.vsIndentStyle.vsIndentStyleBlock
+                g_objOptions.BasicIndentStyle = EnvDTE.vsIndentStyle.vsIndentStyleDefault
             ElseIf sender Is Me.optBasicIndentStyleSmart Then
                 g_objOptions.BasicIndentStyle = EnvDTE.vsIndentStyle.vsIndentStyleSmart
 
             ElseIf sender Is Me.optCSharpIndentStyleNone Then
                 g_objOptions.CSharpIndentStyle = EnvDTE.vsIndentStyle.vsIndentStyleNone
             ElseIf sender Is Me.optCSharpIndentStyleBlock Then
-                g_objOptions.CSharpIndentStyle = EnvDTE.vsIndentStyle.vsIndentStyleBlock
+                g_objOptions.CSharpIndentStyle = EnvDTE.vsIndentStyle.vsIndentStyleDefault
             ElseIf sender Is Me.optCSharpIndentStyleSmart Then
                 g_objOptions.CSharpIndentStyle = EnvDTE.vsIndentStyle.vsIndentStyleSmart
 
             ElseIf sender Is Me.optJSharpIndentStyleNone Then
                 g_objOptions.JSharpIndentStyle = EnvDTE.vsIndentStyle.vsIndentStyleNone
             ElseIf sender Is Me.optJSharpIndentStyleBlock Then
-                g_objOptions.JSharpIndentStyle = EnvDTE.vsIndentStyle.vsIndentStyleBlock
+                g_objOptions.JSharpIndentStyle = EnvDTE.vsIndentStyle.vsIndentStyleDefault
             ElseIf sender Is Me.optJSharpIndentStyleSmart Then
                 g_objOptions.JSharpIndentStyle = EnvDTE.vsIndentStyle.vsIndentStyleSmart
 
@@ -413,9 +413,9 @@ Partial Public Class frmOptions
                     Next
                 End If
 
-                ' Paper sizes are listed only when more than one device is present; with one or
-                ' none the paper list is left as it was.
-                If Me.cmbDevice.Items.Count > 1 Then
+                ' Paper sizes are listed when a device is present; with none the paper list is
+                ' left as it was.
+                If Me.cmbDevice.Items.Count > 0 Then
 
                     ' get the available paper sizes
                     Me.cmbPaperSizes.Items.Clear()
@@ -532,6 +532,24 @@ Partial Public Class frmOptions
             End If
             Me.Enabled = True
             Me.Cursor = Cursors.Default
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Copies the IDE editor's fonts and colours into the options and shows them: the selected
+    ''' font in the font boxes, and the sample.
+    ''' </summary>
+    Private Sub cmdCopyIDEEditorFonts_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdCopyIDEEditorFonts.Click
+        Dim SelectedItem As clsMultipleValues
+
+        Me.Cursor = Cursors.WaitCursor
+        g_objOptions.LoadEditorFontsAndColors()
+        Me.Cursor = Cursors.Default
+        If Me.lstFontFor.SelectedItems.Count = 1 Then
+            SelectedItem = Me.lstFontFor.SelectedItem
+            ShowFontsFor(SelectedItem.getID, True)
+        Else
+            UpdatePreview(False, enSupportedLanguages.BASIC)
         End If
     End Sub
 

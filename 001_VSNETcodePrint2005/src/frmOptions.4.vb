@@ -29,17 +29,13 @@ Partial Public Class frmOptions
                 ' value skips conversion, but the current control values are still stored below.
                 Select Case .MeasuringSystem
                     Case "in"
-                        ' Each Maximum is set before its Value, so the converted value is checked
-                        ' against the new unit's range. 5 in and 12.7 cm are the same limit (5 ×
-                        ' 2.54 = 12.7).
-                        txtTopMargin.Maximum = 5
-                        txtBottomMargin.Maximum = 5
-                        txtLeftMargin.Maximum = 5
-                        txtRightMargin.Maximum = 5
+                        ' The Maximum is lowered only after the values are converted: lowered
+                        ' first, it would clip a value such as 10 cm to 5 before the conversion.
+                        ' 5 in and 12.7 cm are the same limit (5 × 2.54 = 12.7).
                         Try
                             ' 0.394 is a rounded 1/2.54, so a round trip drifts upward: 1 in →
-                            ' 2.54 cm → 1.00076 in. Likewise 12.7 cm becomes 5.0038 in, just above
-                            ' the new maximum of 5.
+                            ' 2.54 cm → 1.00076 in. Likewise 12.7 cm becomes 5.0038 in, which the
+                            ' new maximum of 5 then clips to 5.
                             txtTopMargin.Value = txtTopMargin.Value * 0.394
                         Catch objException
                             ' If the assignment throws, the margin falls to Minimum rather than to
@@ -62,6 +58,10 @@ Partial Public Class frmOptions
                         Catch objException
                             txtRightMargin.Value = txtRightMargin.Minimum
                         End Try
+                        txtTopMargin.Maximum = 5
+                        txtBottomMargin.Maximum = 5
+                        txtLeftMargin.Maximum = 5
+                        txtRightMargin.Maximum = 5
                     Case "cm"
                         txtTopMargin.Maximum = 12.7
                         txtBottomMargin.Maximum = 12.7
@@ -113,9 +113,13 @@ Partial Public Class frmOptions
     Private Sub RefreshBasicEditorData()
         Const PROCEDURE_NAME As String = "RefreshBasicEditorData"
         Dim DEFAULT_CONTEXT As String = ""
+        Dim blnLoading As Boolean = g_LoadingOptions
 
         Try
             g_objTrace.SetContext(COMPONENT_NAME, PROCEDURE_NAME)
+            ' Shown with the loading flag up, so the handlers do not write the shown (cached)
+            ' values back into the IDE's settings when the page is shown again.
+            g_LoadingOptions = True
 
             Select Case g_objOptions.BasicIndentStyle
                 Case Main.enIndentStyle.NONE
@@ -132,12 +136,15 @@ Partial Public Class frmOptions
                     optBasicIndentStyleSmart.Checked = True
             End Select
 
-            ' The sizes go in through Text, not Value.
-            txtBasicIndentSize.Text = g_objOptions.BasicIndentSize.ToString
-            txtBasicTabSize.Text = g_objOptions.BasicTabSize.ToString
+            ' The sizes go in through Value: text put in a box would only be taken up when the box
+            ' is left, after the flag is down again, and then be written back into the IDE.
+            txtBasicIndentSize.Value = g_objOptions.BasicIndentSize
+            txtBasicTabSize.Value = g_objOptions.BasicTabSize
 
         Catch objException As Exception
             ShowError(objException, DEFAULT_CONTEXT)
+        Finally
+            g_LoadingOptions = blnLoading
         End Try
     End Sub 'RefreshBasicEditorData
 
@@ -147,9 +154,11 @@ Partial Public Class frmOptions
     Private Sub RefreshCSharpEditorData()
         Const PROCEDURE_NAME As String = "RefreshCSharpEditorData"
         Dim DEFAULT_CONTEXT As String = ""
+        Dim blnLoading As Boolean = g_LoadingOptions
 
         Try
             g_objTrace.SetContext(COMPONENT_NAME, PROCEDURE_NAME)
+            g_LoadingOptions = True
 
             Select Case g_objOptions.CSharpIndentStyle
                 Case Main.enIndentStyle.NONE
@@ -166,11 +175,13 @@ Partial Public Class frmOptions
                     optCSharpIndentStyleSmart.Checked = True
             End Select
 
-            txtCSharpIndentSize.Text = g_objOptions.CSharpIndentSize.ToString
-            txtCSharpTabSize.Text = g_objOptions.CSharpTabSize.ToString
+            txtCSharpIndentSize.Value = g_objOptions.CSharpIndentSize
+            txtCSharpTabSize.Value = g_objOptions.CSharpTabSize
 
         Catch objException As Exception
             ShowError(objException, DEFAULT_CONTEXT)
+        Finally
+            g_LoadingOptions = blnLoading
         End Try
     End Sub 'RefreshCSharpEditorData
 
@@ -180,9 +191,11 @@ Partial Public Class frmOptions
     Private Sub RefreshCSSEditorData()
         Const PROCEDURE_NAME As String = "RefreshCSSEditorData"
         Dim DEFAULT_CONTEXT As String = ""
+        Dim blnLoading As Boolean = g_LoadingOptions
 
         Try
             g_objTrace.SetContext(COMPONENT_NAME, PROCEDURE_NAME)
+            g_LoadingOptions = True
 
             Select Case g_objOptions.CSSIndentStyle
                 Case Main.enIndentStyle.NONE
@@ -199,11 +212,13 @@ Partial Public Class frmOptions
                     optCSSIndentStyleSmart.Checked = True
             End Select
 
-            txtCSSIndentSize.Text = g_objOptions.CSSIndentSize.ToString
-            txtCSSTabSize.Text = g_objOptions.CSSTabSize.ToString
+            txtCSSIndentSize.Value = g_objOptions.CSSIndentSize
+            txtCSSTabSize.Value = g_objOptions.CSSTabSize
 
         Catch objException As Exception
             ShowError(objException, DEFAULT_CONTEXT)
+        Finally
+            g_LoadingOptions = blnLoading
         End Try
     End Sub 'RefreshCSSEditorData
 
@@ -213,9 +228,11 @@ Partial Public Class frmOptions
     Private Sub RefreshHTMLEditorData()
         Const PROCEDURE_NAME As String = "RefreshHTMLEditorData"
         Dim DEFAULT_CONTEXT As String = ""
+        Dim blnLoading As Boolean = g_LoadingOptions
 
         Try
             g_objTrace.SetContext(COMPONENT_NAME, PROCEDURE_NAME)
+            g_LoadingOptions = True
 
             Select Case g_objOptions.HTMLIndentStyle
                 Case Main.enIndentStyle.NONE
@@ -232,11 +249,13 @@ Partial Public Class frmOptions
                     optHTMLIndentStyleSmart.Checked = True
             End Select
 
-            txtHTMLIndentSize.Text = g_objOptions.HTMLIndentSize.ToString
-            txtHTMLTabSize.Text = g_objOptions.HTMLTabSize.ToString
+            txtHTMLIndentSize.Value = g_objOptions.HTMLIndentSize
+            txtHTMLTabSize.Value = g_objOptions.HTMLTabSize
 
         Catch objException As Exception
             ShowError(objException, DEFAULT_CONTEXT)
+        Finally
+            g_LoadingOptions = blnLoading
         End Try
     End Sub 'RefreshHTMLEditorData
 
@@ -246,9 +265,11 @@ Partial Public Class frmOptions
     Private Sub RefreshJSharpEditorData()
         Const PROCEDURE_NAME As String = "RefreshJSharpEditorData"
         Dim DEFAULT_CONTEXT As String = ""
+        Dim blnLoading As Boolean = g_LoadingOptions
 
         Try
             g_objTrace.SetContext(COMPONENT_NAME, PROCEDURE_NAME)
+            g_LoadingOptions = True
 
             Select Case g_objOptions.JSharpIndentStyle
                 Case Main.enIndentStyle.NONE
@@ -265,11 +286,13 @@ Partial Public Class frmOptions
                     optJSharpIndentStyleSmart.Checked = True
             End Select
 
-            txtJSharpIndentSize.Text = g_objOptions.JSharpIndentSize.ToString
-            txtJSharpTabSize.Text = g_objOptions.JSharpTabSize.ToString
+            txtJSharpIndentSize.Value = g_objOptions.JSharpIndentSize
+            txtJSharpTabSize.Value = g_objOptions.JSharpTabSize
 
         Catch objException As Exception
             ShowError(objException, DEFAULT_CONTEXT)
+        Finally
+            g_LoadingOptions = blnLoading
         End Try
     End Sub 'RefreshJSharpEditorData
 
@@ -279,9 +302,11 @@ Partial Public Class frmOptions
     Private Sub RefreshXMLEditorData()
         Const PROCEDURE_NAME As String = "RefreshXMLEditorData"
         Dim DEFAULT_CONTEXT As String = ""
+        Dim blnLoading As Boolean = g_LoadingOptions
 
         Try
             g_objTrace.SetContext(COMPONENT_NAME, PROCEDURE_NAME)
+            g_LoadingOptions = True
 
             Select Case g_objOptions.XMLIndentStyle
                 Case Main.enIndentStyle.NONE
@@ -298,11 +323,13 @@ Partial Public Class frmOptions
                     optXMLIndentStyleSmart.Checked = True
             End Select
 
-            txtXMLIndentSize.Text = g_objOptions.XMLIndentSize.ToString
-            txtXMLTabSize.Text = g_objOptions.XMLTabSize.ToString
+            txtXMLIndentSize.Value = g_objOptions.XMLIndentSize
+            txtXMLTabSize.Value = g_objOptions.XMLTabSize
 
         Catch objException As Exception
             ShowError(objException, DEFAULT_CONTEXT)
+        Finally
+            g_LoadingOptions = blnLoading
         End Try
     End Sub 'RefreshXMLEditorData
 
@@ -408,7 +435,7 @@ Partial Public Class frmOptions
             ' told apart from user edits.
             m_LoadingDivider = True
 
-            Divider = g_objOptions.Dividers.Item(DividerFor)
+            Divider = g_objOptions.Dividers(DividerFor)
             With Divider
                 If .Kind = enDividerKind.DIVIDER_LINE Then
                     rbtnDividerLine.Checked = True
@@ -467,7 +494,6 @@ Partial Public Class frmOptions
                 Index = cboFontSize.FindString(sFind)
                 cboFontSize.SelectedIndex = Index
 
-                lblColor.Visible = clrFonts.Visible
                 clrFonts.Color = TranslateColor(Font.Foreground)
 
                 chkFontBold.Checked = Font.Bold
@@ -485,7 +511,6 @@ Partial Public Class frmOptions
                     cboFontName.Enabled = True
                     chkFontBold.Enabled = True
                 End If
-                lblColor.Visible = clrFonts.Visible
 
                 g_LoadingFonts = False
 

@@ -141,6 +141,11 @@ Partial Public Class frmOptions
             txtWatermarkBitmapFile.Text = g_objOptions.General.WatermarkBitmapFile
             txtCoversheetFileName.Text = g_objOptions.General.CoverSheetFileName
 
+            'Show the preview language,
+            For Each objLanguage As clsMultipleValues In cboPreviewLanguage.Items
+                If objLanguage.getID = g_objOptions.General.PreviewLanguage Then cboPreviewLanguage.SelectedItem = objLanguage
+            Next
+
             'Show the other miscelaneous options,
             chkPrintConnections.Checked = g_objOptions.General.PrintConnections
             chkPrintTOC.Checked = g_objOptions.General.PrintTOC
@@ -156,9 +161,9 @@ Partial Public Class frmOptions
             chkBasicFormatSourceCode.Checked = g_objOptions.Indenting.Basic.FormatSourceCode
             chkCSharpFormatSourceCode.Checked = g_objOptions.Indenting.CSharp.FormatSourceCode
             chkJSharpFormatSourceCode.Checked = g_objOptions.Indenting.JSharp.FormatSourceCode
+            chkHTMLFormatSourceCode.Checked = g_objOptions.Indenting.HTML.FormatSourceCode
+            chkCSSFormatSourceCode.Checked = g_objOptions.Indenting.CSS.FormatSourceCode
 
-            'Show the font options.
-            ShowFontsFor(CType(lstFontFor.Items.Item(0), clsMultipleValues).getID, True)
             ' The checkbox is the inverse of ColorMode: checked means colour printing is off.
             chkMonochromePrinting.Checked = Not g_objOptions.Printer.ColorMode
             chkUseEditorFonts.Checked = g_objOptions.General.UseEditorFonts
@@ -310,6 +315,11 @@ Partial Public Class frmOptions
 
             g_LoadingOptions = False
 
+            'Show the font options of the selected font (ShowFontsFor does nothing while loading).
+            If lstFontFor.SelectedItems.Count = 1 Then
+                ShowFontsFor(CType(lstFontFor.SelectedItem, clsMultipleValues).getID, False)
+            End If
+
         Catch ex As Exception
             ShowError(ex, l_strMsg)
         End Try
@@ -443,6 +453,117 @@ Partial Public Class frmOptions
         End Try
 
     End Sub
+
+    ''' <summary>
+    ''' Sets Bold on every selected font, as the Bold button of tbFontAttributes does, and redraws
+    ''' the sample. Ticking the box while ShowFontsFor shows a font changes nothing.
+    ''' </summary>
+    Private Sub chkFontBold_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles chkFontBold.CheckedChanged
+
+        Dim l_strMsg As String = ""
+
+        Try
+
+            If Not g_LoadingOptions And Not g_LoadingFonts Then
+
+                Dim l_objMultipleValues As clsMultipleValues
+
+                For Each l_objMultipleValues In lstFontFor.SelectedItems
+                    g_objOptions.Fonts.Item(l_objMultipleValues.getID).Bold = chkFontBold.Checked
+                Next
+
+                'Update the sample output...
+                UpdatePreview(False, enSupportedLanguages.BASIC)
+
+            End If
+
+        Catch ex As Exception
+            ShowError(ex, l_strMsg)
+        End Try
+
+    End Sub
+
+    ''' <summary>
+    ''' Draws the short sample of a language (config\samples, shipped with the add-in) through the
+    ''' code processor into the preview with the current options, so a change shows at once. Every
+    ''' page passes False for UseLanguage: the sample is then drawn in the language chosen under
+    ''' "Show Preview In" (General.PreviewLanguage), and Language only stands in when none is
+    ''' chosen. True draws Language itself. Nothing is drawn while the options load or while a
+    ''' drawing is under way.
+    ''' </summary>
+    Friend Sub UpdatePreview(ByVal UseLanguage As Boolean, ByVal Language As enSupportedLanguages)
+
+        Dim l_strMsg As String = ""
+        Dim l_strFileName As String
+        Dim l_objDocument As Global.S1PrintPreviewControl.S1PrintDocument
+
+        If g_LoadingOptions Or m_UpdatePreview Then
+            Exit Sub
+        End If
+
+        Try
+
+            m_UpdatePreview = True
+
+            If Not UseLanguage And g_objOptions.General.PreviewLanguage <> enSupportedLanguages.NONE Then
+                Language = g_objOptions.General.PreviewLanguage
+            End If
+
+            Select Case Language
+                Case enSupportedLanguages.CSHARP
+                    l_strFileName = "Sample.cs"
+                Case enSupportedLanguages.JSHARP
+                    l_strFileName = "Sample.jsl"
+                Case enSupportedLanguages.HTML
+                    l_strFileName = "Sample.htm"
+                Case enSupportedLanguages.CSS
+                    l_strFileName = "Sample.css"
+                Case enSupportedLanguages.XML
+                    l_strFileName = "Sample.xml"
+                Case Else
+                    'Not .vb, which the project would compile.
+                    Language = enSupportedLanguages.BASIC
+                    l_strFileName = "Sample.bas"
+            End Select
+            l_strMsg = Path.Combine(Path.Combine(Path.Combine(getAddinPath(), "config"), "samples"), l_strFileName)
+
+            Me.Cursor = Cursors.WaitCursor
+
+            'A new document each time, laid out and generated by the code processor.
+            l_objDocument = New Global.S1PrintPreviewControl.S1PrintDocument
+            g_objCodeProcessor.RenderFile(l_strMsg, Language, l_objDocument)
+            S1PrintPreviewControl.Document = l_objDocument
+
+        Catch ex As Exception
+            ShowError(ex, l_strMsg)
+        Finally
+            Me.Cursor = Cursors.Default
+            m_UpdatePreview = False
+        End Try
+
+    End Sub
+
+    ''' <summary>
+    ''' Sets the four margin boxes' limits for the unit in Margins.MeasuringSystem: up to 5 in or
+    ''' 12.7 cm, the limits RecalculateMargins sets when the unit changes. The minimum is left as
+    ''' it is. A box holding more than the new maximum is clipped to it.
+    ''' </summary>
+    Private Sub ValidateMargins()
+
+        Dim l_decMaximum As Decimal
+
+        If g_objOptions.PageLayout.Margins.MeasuringSystem = "cm" Then
+            l_decMaximum = 12.7D
+        Else
+            l_decMaximum = 5D
+        End If
+
+        txtTopMargin.Maximum = l_decMaximum
+        txtBottomMargin.Maximum = l_decMaximum
+        txtLeftMargin.Maximum = l_decMaximum
+        txtRightMargin.Maximum = l_decMaximum
+
+    End Sub
 #End Region
 
 #Region " Treeview Handlers "
@@ -534,6 +655,22 @@ Partial Public Class frmOptions
 #End Region
 
 #Region " Event Handlers... "
+
+    ''' <summary>
+    ''' Keeps the language chosen under "Show Preview In" (saved with the options) and redraws the
+    ''' sample in it.
+    ''' </summary>
+    Private Sub cboPreviewLanguage_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles cboPreviewLanguage.SelectedIndexChanged
+
+        Dim objItem As clsMultipleValues
+
+        If Not g_LoadingOptions And cboPreviewLanguage.SelectedIndex >= 0 Then
+            objItem = cboPreviewLanguage.SelectedItem
+            g_objOptions.General.PreviewLanguage = objItem.getID
+            UpdatePreview(True, objItem.getID)
+        End If
+
+    End Sub
 
     ''' <summary>
     ''' This runs even while options are loading, so every change, including the initial fill, is

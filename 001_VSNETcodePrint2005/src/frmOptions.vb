@@ -84,9 +84,9 @@ Partial Public Class frmOptions
 	''' <summary>
 	''' This is a Microsoft.VisualBasic.Collection, so indexes start at 1. Keys compare without
 	''' regard to case whatever Option Compare says. Adding a key that already exists, or reading a
-	''' key that is absent, throws ArgumentException. The field stays Nothing until it is assigned.
+	''' key that is absent, throws ArgumentException. InitialiseForm empties and refills it.
 	''' </summary>
-	Private m_FontKeys As Collection
+	Private m_FontKeys As New Collection
 
 	''' <summary>
 	''' This String starts as Nothing, not an empty string. Under Option Compare Text, = comparisons
@@ -98,12 +98,12 @@ Partial Public Class frmOptions
 	''' </summary>
 	Private m_LoadingDivider As Boolean
 	''' <summary>
-	''' This Boolean also starts as False until code sets it.
+	''' True while UpdatePreview draws, so a redraw asked for from inside that drawing is skipped.
 	''' </summary>
 	Private m_UpdatePreview As Boolean
 	''' <summary>
 	''' Same Collection rules as m_FontKeys apply: indexes start at 1, keys ignore case, and a
-	''' duplicate or missing key throws. The field stays Nothing until it is assigned.
+	''' duplicate or missing key throws. Unlike m_FontKeys, it stays Nothing until it is assigned.
 	''' </summary>
 	Private m_colSource As Collection
 

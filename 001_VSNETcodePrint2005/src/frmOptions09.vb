@@ -273,9 +273,9 @@ Partial Public Class frmOptions
 
         With lstDividerFor
             .Items.Clear()
-            .Items.Add(New clsMultipleValues("Namespace Header", enDividers.DIV_HEADER_NAMESPACE))
-            .Items.Add(New clsMultipleValues("Class/Module Header", enDividers.DIV_HEADER_CLASS))
-            .Items.Add(New clsMultipleValues("Procedure Header", enDividers.DIV_HEADER_PROCEDURE))
+            .Items.Add(New clsMultipleValues("Namespace Header", enDividers.NAMESPACES))
+            .Items.Add(New clsMultipleValues("Class/Module Header", enDividers.CLASS_MODULES))
+            .Items.Add(New clsMultipleValues("Procedure Header", enDividers.PROCEDURES))
             ' No ShowDividerFor call happens here because the loading flag suppresses the
             ' SelectedIndexChanged handler.
             .SelectedIndex = 0
@@ -406,7 +406,7 @@ Partial Public Class frmOptions
         If sender Is optLineSpacingSingle Then
           If optLineSpacingSingle.Checked Then
             g_objOptions.Printer.LineSpacing = 100
-            ' The preview is always redrawn as Basic here, whichever language page is showing.
+            ' The preview is redrawn in the chosen preview language; BASIC only stands in for none.
             UpdatePreview(False, enSupportedLanguages.BASIC)
           End If
         ElseIf sender Is optLineSpacing1Point5 Then
