@@ -601,7 +601,7 @@ Public Class Connect
 
                     ' Tracing is turned on only when the stored level is exactly "1". Before
                     ' this point SetTrace is False, so earlier steps are not traced.
-                    If g_objOptions.LoadOption("Options/Trace", "Level", 0, -1, -1).Equals("1") Then
+                    If CStr(g_objOptions.LoadOption("Options/Trace", "Level", 0, -1, -1)).Equals("1") Then
                         g_objTrace.SetTrace = True
                     End If
 

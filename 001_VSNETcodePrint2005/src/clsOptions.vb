@@ -2105,6 +2105,9 @@ Class clsOptions
 
                     End If
 
+                    ' LoadFonts keys each font by its name with spaces as underscores.
+                    FontName = FontName.Replace(" ", "_")
+
                     g_objTrace.Context = "Get the Font Object for font name '" & FontName & "'"
                     ' Only fonts already loaded from the options file are updated. Editor items
                     ' with no matching entry are skipped.
