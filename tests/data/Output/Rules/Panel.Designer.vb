@@ -1,0 +1,2 @@
+Partial Class Panel
+End Class
