@@ -204,6 +204,7 @@ Partial Public Class frmOptions
             ElseIf cbo Is Me.cmbFooterRight Then
                 g_objOptions.PageLayout.FooterCodes.Right = cbo.Text
             End If
+            UpdatePreview(False, enSupportedLanguages.BASIC)
         End If
     End Sub
 
@@ -231,6 +232,7 @@ Partial Public Class frmOptions
             ElseIf cbo Is Me.cmbHeaderRight Then
                 g_objOptions.PageLayout.HeaderCodes.Right = cbo.Text
             End If
+            UpdatePreview(False, enSupportedLanguages.BASIC)
         End If
     End Sub
 
