@@ -81,13 +81,13 @@ Public Class RegisterHelpAboutTests
                 Dim frm As frmHelp = Application.OpenForms.OfType(Of frmHelp).Single
                 Try
                     Assert.True(frm.Visible)
-                    Assert.Equal("Contents", frm.trwContents.SelectedNode.Text)
                     Dim sText As String = frm.rtbHelp.Text
                     Assert.Contains(vbLf & "Contents" & vbLf, sText)
                     Assert.Equal(sText.IndexOf(vbLf & "Contents" & vbLf) + 1, frm.rtbHelp.SelectionStart)
                     For Each sEntry As String In {"The commands", "Print What: the scopes", "The options", "Registration"}
                         Assert.Contains(vbLf & sEntry, sText)
                     Next
+                    Assert.True(frm.rtbHelp.SelectionFont.Bold)
                 Finally
                     frm.Close()
                 End Try
