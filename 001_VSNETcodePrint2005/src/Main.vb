@@ -426,7 +426,7 @@ Friend Module Main
         End Select
     End Function
 
-    Private Function FileDate(ByVal FileName As String) As String
+    Friend Function FileDate(ByVal FileName As String) As String
         If File.Exists(FileName) Then Return File.GetLastWriteTime(FileName).ToString
         Return ""
     End Function

@@ -1179,11 +1179,6 @@ Friend Class clsCodeProcessor
         Next
     End Sub
 
-    Private Function FileDate(ByVal FileName As String) As String
-        If File.Exists(FileName) Then Return File.GetLastWriteTime(FileName).ToString
-        Return ""
-    End Function
-
 #End Region
 
 End Class
