@@ -382,7 +382,8 @@ Public Class HostForm
         If m_Building OrElse m_EditorDoc Is Nothing Then Return
         Dim l1 As Integer, c1 As Integer, l2 As Integer, c2 As Integer
         m_EditorDoc.Buffer.FromAbsolute(m_Editor.SelectionStart + 1, l1, c1)
-        m_EditorDoc.Buffer.FromAbsolute(m_Editor.SelectionStart + m_Editor.SelectionLength + 1, l2, c2)
+        ' Mono's SelectionLength counts each line break twice; the selected text has the true length.
+        m_EditorDoc.Buffer.FromAbsolute(m_Editor.SelectionStart + m_Editor.SelectedText.Length + 1, l2, c2)
         m_EditorDoc.Selection.SetRange(l1, c1, l2, c2)
         m_Ide.Host.m_ExplorerActive = False
         UpdateStatus()
