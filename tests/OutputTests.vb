@@ -212,6 +212,35 @@ Public Class OutputTests
         Assert.Contains("\fnil Times New Roman;", rtf)
     End Sub
 
+    <Fact>
+    Public Sub EachPrintAndExportOfAnEvaluationCopyComesAfterTheNotice()
+        Dim sFile As String = Path.Combine(Path.GetTempPath, Guid.NewGuid.ToString("N") & ".html")
+        Using boxes As New ModalCloser
+            Dim ide As devenv.IDE = StartPlain()
+            ide.OpenDocument(Sample("VbApp/Module1.vb"))
+            Exec(ide, "Preview_CurrentProjectItem")
+            Dim preview As frmPreview = Application.OpenForms.OfType(Of frmPreview).Single
+            preview.ppcPreview.Controls.OfType(Of ToolStrip).Single.Items.Cast(Of ToolStripItem).Single(Function(i) i.Text = "Print").PerformClick()
+            PreviewsShown()
+            Assert.StartsWith("frmNag", boxes.Shown(0))
+            Assert.Equal(2, boxes.Shown.Count) ' then the print dialog
+            Try
+                For Each sCommand As String In {"Export_CurrentSolutionDetails", "Export_CurrentProjectDetails", "Export_SelectedProjectItems"}
+                    ide.SelectItems("notes.txt")
+                    g_objCodeProcessor.ExportFileName = sFile
+                    Exec(ide, sCommand)
+                    Assert.True(File.Exists(sFile), sCommand)
+                    File.Delete(sFile)
+                Next
+            Finally
+                g_objCodeProcessor.ExportFileName = ""
+            End Try
+            Assert.Equal(5, boxes.Shown.Count)
+            Assert.All(boxes.Shown.Skip(2), Sub(s) Assert.StartsWith("frmNag", s))
+            ide.DisconnectAddIn()
+        End Using
+    End Sub
+
     ''' <summary>The PDFs in PDF under HOME or under the account's home (where the PDF printer writes).</summary>
     Private Shared Function PdfFiles() As IEnumerable(Of String)
         Dim account As String = File.ReadAllLines("/etc/passwd").First(Function(l) l.StartsWith(Environment.UserName & ":")).Split(":"c)(5)

@@ -156,9 +156,10 @@ Friend Class clsCodeProcessor
             Select Case OutputType
                 Case enOutputType.otPreview
                     frm.Document = m_Document
+                    frm.Languages.AddRange(m_Languages)
                     frm.Show()
                 Case enOutputType.otPrint
-                    ShowEvaluationNotice()
+                    ShowEvaluationNotice(m_Languages)
                     m_Document.Print(g_objOptions.Printer.Device)
                 Case enOutputType.otExport
                     Dim sFileName As String = ExportFileName
@@ -170,7 +171,7 @@ Friend Class clsCodeProcessor
                             sFileName = dlg.FileName
                         End Using
                     End If
-                    ShowEvaluationNotice()
+                    ShowEvaluationNotice(m_Languages)
                     m_Document.Export(sFileName)
             End Select
 
@@ -286,10 +287,16 @@ Friend Class clsCodeProcessor
         Return sResult & Codes.Substring(i)
     End Function
 
-    ''' <summary>Shows the evaluation notice when a language laid out is not registered.</summary>
-    Private Sub ShowEvaluationNotice()
-        Dim bRegistered As Boolean = True
-        For Each enLanguage As enSupportedLanguages In m_Languages
+    ''' <summary>
+    ''' Shows the evaluation notice unless the copy is registered (a language is) and each of
+    ''' Languages, the languages laid out, is registered.
+    ''' </summary>
+    Friend Sub ShowEvaluationNotice(ByVal Languages As List(Of enSupportedLanguages))
+        Dim bRegistered As Boolean
+        With g_RegisteredLanguages
+            bRegistered = .Basic Or .CSharp Or .JSharp Or .ASP Or .CSS
+        End With
+        For Each enLanguage As enSupportedLanguages In Languages
             Select Case enLanguage
                 Case enSupportedLanguages.BASIC : bRegistered = bRegistered And g_RegisteredLanguages.Basic
                 Case enSupportedLanguages.CSHARP : bRegistered = bRegistered And g_RegisteredLanguages.CSharp

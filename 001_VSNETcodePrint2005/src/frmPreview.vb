@@ -11,6 +11,8 @@ Friend Class frmPreview
     Private Const COMPONENT_NAME As String = "frmPreview"
 
     Friend WithEvents ppcPreview As S1PrintPreviewControl.S1PrintPreviewControl
+    ''' <summary>The languages laid out in the document.</summary>
+    Friend ReadOnly Languages As New List(Of enSupportedLanguages)
 
     Friend Sub New()
         Try
@@ -45,6 +47,11 @@ Friend Class frmPreview
             ppcPreview.Document = value
         End Set
     End Property
+
+    ''' <summary>The preview's Print button prints after the evaluation notice, as Print does.</summary>
+    Private Sub ppcPreview_PrintClicked(ByVal sender As Object, ByVal e As EventArgs) Handles ppcPreview.PrintClicked
+        g_objCodeProcessor.ShowEvaluationNotice(Languages)
+    End Sub
 
     Private Sub frmPreview_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
         Try

@@ -225,7 +225,9 @@ Namespace S1PrintPreviewControl
         End Sub
 
         Private Sub ZoomBy(ByVal factor As Double)
-            Dim z As Double = m_Preview.Zoom * factor
+            ' Mono's control reads Zoom 0 while it zooms itself, so whole page steps from its fitted size.
+            Dim page As SizeF = PageSizeInPixels()
+            Dim z As Double = If(m_Preview.AutoZoom, Math.Min((m_Preview.ClientSize.Width - 20) / page.Width, (m_Preview.ClientSize.Height - 20) / page.Height), m_Preview.Zoom) * factor
             m_ZoomMode = Global.C1.Win.C1Preview.ZoomModeEnum.Custom
             m_Preview.AutoZoom = False
             m_Preview.Zoom = Math.Max(0.05, Math.Min(10, z))
@@ -240,31 +242,41 @@ Namespace S1PrintPreviewControl
                     m_Preview.Zoom = 1.0
                 Case Global.C1.Win.C1Preview.ZoomModeEnum.PageWidth
                     m_Preview.AutoZoom = False
-                    Dim pageWidthPt As Single = 612
-                    If m_Document.Pages.Count > 0 Then
-                        pageWidthPt = m_Document.Pages(Math.Min(m_Preview.StartPage, m_Document.Pages.Count - 1)).Width
-                    End If
-                    Dim dpi As Single = 96
-                    Try
-                        Using g As Graphics = m_Preview.CreateGraphics()
-                            dpi = g.DpiX
-                        End Using
-                    Catch
-                    End Try
                     Dim available As Integer = m_Preview.ClientSize.Width - 50
-                    If available > 50 Then m_Preview.Zoom = available / (pageWidthPt / 72.0F * dpi)
+                    If available > 50 Then m_Preview.Zoom = available / PageSizeInPixels().Width
                 Case Else
                     m_Preview.AutoZoom = False
             End Select
         End Sub
+
+        ''' <summary>The shown page's size on screen at 100%.</summary>
+        Private Function PageSizeInPixels() As SizeF
+            Dim size As New SizeF(612, 792)
+            If m_Document.Pages.Count > 0 Then
+                Dim page = m_Document.Pages(Math.Min(m_Preview.StartPage, m_Document.Pages.Count - 1))
+                size = New SizeF(page.Width, page.Height)
+            End If
+            Dim dpi As Single = 96
+            Try
+                Using g As Graphics = m_Preview.CreateGraphics()
+                    dpi = g.DpiX
+                End Using
+            Catch
+            End Try
+            Return New SizeF(size.Width / 72.0F * dpi, size.Height / 72.0F * dpi)
+        End Function
 
         Protected Overrides Sub OnResize(ByVal e As EventArgs)
             MyBase.OnResize(e)
             If m_ZoomMode = Global.C1.Win.C1Preview.ZoomModeEnum.PageWidth Then ApplyZoom()
         End Sub
 
+        ''' <summary>Raised when the Print button is clicked, before the print dialog.</summary>
+        Public Event PrintClicked As EventHandler
+
         Private Sub PrintDocument()
             Try
+                RaiseEvent PrintClicked(Me, EventArgs.Empty)
                 Using dlg As New PrintDialog()
                     dlg.UseEXDialog = True
                     If dlg.ShowDialog(Me) = DialogResult.OK Then m_Document.Print(dlg.PrinterSettings.PrinterName)
