@@ -127,7 +127,7 @@ Namespace S1PrintPreviewControl
     Public Class S1PrintPreviewControl
         Inherits UserControl
 
-        Private ReadOnly m_Preview As New PrintPreviewControl()
+        Private ReadOnly m_Preview As New FocusKeepingPreview()
         Private ReadOnly m_Tools As New ToolStrip()
         Private ReadOnly m_PageLabel As New ToolStripLabel()
         Private m_Document As S1PrintDocument = New S1PrintDocument()
@@ -225,9 +225,12 @@ Namespace S1PrintPreviewControl
         End Sub
 
         Private Sub ZoomBy(ByVal factor As Double)
-            ' Mono's control reads Zoom 0 while it zooms itself, so whole page steps from its fitted size.
+            ' Mono's control reads Zoom 0 while it fits the pages itself: to its width, or to half its
+            ' height (it leaves room for two rows), inside 8-pixel margins. Zoom steps from that size.
             Dim page As SizeF = PageSizeInPixels()
-            Dim z As Double = If(m_Preview.AutoZoom, Math.Min((m_Preview.ClientSize.Width - 20) / page.Width, (m_Preview.ClientSize.Height - 20) / page.Height), m_Preview.Zoom) * factor
+            Dim z As Double = m_Preview.Zoom
+            If m_Preview.AutoZoom Then z = Math.Min((m_Preview.ClientSize.Width - 16) / page.Width, (m_Preview.ClientSize.Height - 24) / 2 / page.Height)
+            z *= factor
             m_ZoomMode = Global.C1.Win.C1Preview.ZoomModeEnum.Custom
             m_Preview.AutoZoom = False
             m_Preview.Zoom = Math.Max(0.05, Math.Min(10, z))
@@ -249,21 +252,14 @@ Namespace S1PrintPreviewControl
             End Select
         End Sub
 
-        ''' <summary>The shown page's size on screen at 100%.</summary>
+        ''' <summary>The shown page's size on screen at 100%: a pixel for each hundredth of an inch.</summary>
         Private Function PageSizeInPixels() As SizeF
             Dim size As New SizeF(612, 792)
             If m_Document.Pages.Count > 0 Then
                 Dim page = m_Document.Pages(Math.Min(m_Preview.StartPage, m_Document.Pages.Count - 1))
                 size = New SizeF(page.Width, page.Height)
             End If
-            Dim dpi As Single = 96
-            Try
-                Using g As Graphics = m_Preview.CreateGraphics()
-                    dpi = g.DpiX
-                End Using
-            Catch
-            End Try
-            Return New SizeF(size.Width / 72.0F * dpi, size.Height / 72.0F * dpi)
+            Return New SizeF(size.Width / 0.72F, size.Height / 0.72F)
         End Function
 
         Protected Overrides Sub OnResize(ByVal e As EventArgs)
@@ -286,6 +282,31 @@ Namespace S1PrintPreviewControl
             End Try
         End Sub
 
+    End Class
+
+    ''' <summary>
+    ''' Mono's preview control shows a printing status window while it draws new pages, which takes
+    ''' the keyboard focus from the window's control; the focus, and a text box's caret, are given
+    ''' back after drawing.
+    ''' </summary>
+    Friend Class FocusKeepingPreview
+        Inherits PrintPreviewControl
+
+        Protected Overrides Sub OnPaint(ByVal e As PaintEventArgs)
+            Dim frm As Form = FindForm()
+            Dim focused As Control = If(frm Is Nothing, Nothing, frm.ActiveControl)
+            If focused Is Nothing OrElse Not focused.Focused Then
+                MyBase.OnPaint(e)
+                Return
+            End If
+            Dim box As Object = If(TypeOf focused Is ComboBox OrElse TypeOf focused Is TextBoxBase, focused, Nothing)
+            Dim start, length As Integer
+            If box IsNot Nothing Then start = box.SelectionStart : length = box.SelectionLength
+            MyBase.OnPaint(e)
+            If focused.Focused Then Return
+            focused.Focus()
+            If box IsNot Nothing Then box.Select(start, length)
+        End Sub
     End Class
 
 End Namespace
