@@ -84,6 +84,8 @@ Public Class OptionsDialogTests
     Public Sub ChangesOnEachKindOfPageAreKeptShownInTheSampleAndSavedByOK()
         Dim ide = StartIDE()
         Dim basic As EnvDTE.Properties = ide.DTE.Properties("TextEditor", "Basic")
+        Dim owner As New Form With {.Text = "IDE"}
+        owner.Show()
         Try
             Dim boxes = Options(ide, Sub(frm)
                 ShowPage(frm, "Fonts", frm.tbMain_Fonts)
@@ -134,6 +136,7 @@ Public Class OptionsDialogTests
             End Sub)
 
             Assert.Empty(boxes)
+            Assert.True(owner.Enabled)
             Assert.Equal("12", ReadOption("Options/Fonts/Font[@Name='Keyword']", "FontSize"))
             Assert.Equal("1", ReadOption("Options/PageLayout", "Orientation"))
             Assert.Equal("1.5", ReadOption("Options/PageLayout/Margins", "Left"))
@@ -143,6 +146,7 @@ Public Class OptionsDialogTests
             Assert.Equal("0", ReadOption("Options/Dividers/ClassModules", "Kind"))
             Assert.Equal("0", ReadOption("Options/General", "PrintTOC"))
         Finally
+            owner.Dispose()
             ide.DisconnectAddIn()
         End Try
     End Sub

@@ -353,8 +353,9 @@ Partial Public Class frmOptions
             ' reported under "Save options" and the dialog stays visible.
             g_objOptions.SaveOptions()
 
-            ' Hidden rather than closed, so the form instance remains for reuse.
-            Me.Visible = False
+            ' Ends ShowDialog, which hides the form rather than disposing it, so the instance
+            ' remains for reuse (hiding it alone leaves the owner window disabled under Mono).
+            Me.DialogResult = DialogResult.OK
 
         Catch ex As System.Exception
             ShowError(ex, strFunctionName)
