@@ -543,6 +543,11 @@ Partial Public Class frmOptions
 
     End Sub
 
+    ''' <summary>The sample's Print button prints after the evaluation notice, as Print does.</summary>
+    Private Sub S1PrintPreviewControl_PrintClicked(ByVal sender As Object, ByVal e As EventArgs) Handles S1PrintPreviewControl.PrintClicked
+        g_objCodeProcessor.ShowEvaluationNotice(New List(Of enSupportedLanguages))
+    End Sub
+
     ''' <summary>
     ''' Sets the four margin boxes' limits for the unit in Margins.MeasuringSystem: up to 5 in or
     ''' 12.7 cm, the limits RecalculateMargins sets when the unit changes. The minimum is left as
