@@ -48,6 +48,20 @@ Public Class StartStopTests
     End Sub
 
     <Fact>
+    Public Sub AnotherVisualStudioVersionGetsTheNoticeAndNoMenuOrToolbar()
+        Using boxes As New ModalCloser
+            Dim ide As devenv.IDE = devenv.IDE.Create(Path.Combine(SampleFolder, "Sample.sln"))
+            ide.Host.Version = "7.1"
+            ide.ConnectAddIn()
+            Assert.Matches("^frmPurchase: .*VS\.NETcodePrint Version \d+\.\d+\.\d+\.\d+ is only designed to work Visual Studio 2005", boxes.Shown(0))
+            Assert.Null(ide.MenuItem("VS.NETcodePrint"))
+            Assert.Null(ide.Bar(TOOLBAR))
+            ide.DisconnectAddIn()
+            Assert.Single(boxes.Shown)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub ShowToolbarTogglesToolbarAndFaceAndTheChoiceIsSaved()
         Using boxes As New ModalCloser
             Dim ide As devenv.IDE = StartIDE()

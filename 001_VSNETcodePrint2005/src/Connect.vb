@@ -528,7 +528,7 @@ Public Class Connect
             m_ApplicationObject = DirectCast(application, EnvDTE80.DTE2)
             m_AddInInstance = DirectCast(addInInst, EnvDTE.AddIn)
             ' g_Initialised is set before the host version check, so the early exits below
-            ' leave it True.
+            ' leave it True; the host version check sets it False.
             g_LoadingOptions = True
 
             'substitue set cast operator for vb6 code.. type mismatch error
@@ -545,10 +545,14 @@ Public Class Connect
             ' Make sure this code should only be active in VS 2005
             ' Its use will override Ready, Error and other important prompts if
             ' used in earlier versions such as VS 2003. Earlier versions have their own add-in project
+            ' frmPurchase shows the product's name and version, not set yet.
             If Not DirectCast(g_objDTE, EnvDTE._DTE).Version.StartsWith("8") Then
-                MsgBox("This version of VSNETcodePrint Addin is not suitable for Visual Studio 2005. " & vbCrLf & vbCrLf & _
-                               "Please visit our website http://www.vendor.example " & _
-                               "for the correct version." & vbCrLf & vbCrLf, MsgBoxStyle.MsgBoxSetForeground)
+                g_ProductDisplayName = MY_COMMAND_NAME
+                g_ProductVersion = String.Format("Version {0}", System.Reflection.Assembly.GetExecutingAssembly.GetName.Version)
+                Using frm As New frmPurchase
+                    frm.ShowDialog()
+                End Using
+                g_Initialised = False ' nothing was built for OnDisconnection to remove
                 Exit Sub
             End If
 

@@ -16,7 +16,7 @@ Public Class HostDTE
     Friend m_ActiveDocument As HostDocument
     Friend ReadOnly m_SelectedItems As HostSelectedItems
 
-    Public ReadOnly Property Version As String = "8.0"
+    Public Property Version As String = "8.0"
     Public ReadOnly Property Name As String = "Microsoft Visual Studio"
     Public ReadOnly Property Edition As String = "Professional"
     Public ReadOnly Property RegistryRoot As String = "Software\Microsoft\VisualStudio\8.0"

@@ -3,13 +3,14 @@
 ' The host's start program: creates the stand-in IDE, loads the add-in into it and shows its
 ' window.
 '
-'   devenv.exe [--solution <.sln or project file>]
+'   devenv.exe [--solution <.sln or project file>] [--host-version <version>]
 '              [--document <file> [--line N | --select A-B]]
 '              [--selected <name;name...>]
 '              [--command <command name>]...  [--exit]
 '
 ' --command runs a command (e.g. VSNETcodePrint2005_Preview_CurrentClass) once the window is
-' up; --exit closes the window (unloading the add-in) after the commands.
+' up; --exit closes the window (unloading the add-in) after the commands. --host-version is the
+' Visual Studio version the add-in is told (DTE.Version, "8.0" for Visual Studio 2005).
 Public Module Program
 
     <STAThread>
@@ -21,6 +22,7 @@ Public Module Program
         Dim selected As String = Nothing
         Dim commands As New List(Of String)
         Dim exitAfter As Boolean = False
+        Dim hostVersion As String = "8.0"
         Try
             Dim i As Integer = 0
             While i < args.Length
@@ -41,8 +43,9 @@ Public Module Program
                     Case "--selected" : selected = value()
                     Case "--command" : commands.Add(value())
                     Case "--exit" : exitAfter = True
+                    Case "--host-version" : hostVersion = value()
                     Case "--help", "-h", "/?"
-                        Console.WriteLine("devenv [--solution <sln|vbproj|csproj>] [--document <file> [--line N | --select A-B]] [--selected <name;name>] [--command <name>]... [--exit]")
+                        Console.WriteLine("devenv [--solution <sln|vbproj|csproj>] [--host-version <version>] [--document <file> [--line N | --select A-B]] [--selected <name;name>] [--command <name>]... [--exit]")
                         Return 0
                     Case Else
                         Throw New ArgumentException("Unknown option " & a)
@@ -61,6 +64,7 @@ Public Module Program
         Dim ide As IDE
         Try
             ide = IDE.Create(solution)
+            ide.Host.Version = hostVersion
             ' The document is opened last: the current project is then its project.
             If selected IsNot Nothing Then ide.SelectItems(selected.Split(";"c))
             If document IsNot Nothing Then
