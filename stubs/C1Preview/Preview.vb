@@ -227,9 +227,11 @@ Namespace S1PrintPreviewControl
         Private Sub ZoomBy(ByVal factor As Double)
             ' Mono's control reads Zoom 0 while it fits the pages itself: to its width, or to half its
             ' height (it leaves room for two rows), inside 8-pixel margins. Zoom steps from that size.
-            Dim page As SizeF = PageSizeInPixels()
             Dim z As Double = m_Preview.Zoom
-            If m_Preview.AutoZoom Then z = Math.Min((m_Preview.ClientSize.Width - 16) / page.Width, (m_Preview.ClientSize.Height - 24) / 2 / page.Height)
+            If m_Preview.AutoZoom Then
+                Dim page As SizeF = PageSizeInPixels()
+                z = Math.Min((m_Preview.ClientSize.Width - 16) / page.Width, (m_Preview.ClientSize.Height - 24) / 2 / page.Height)
+            End If
             z *= factor
             m_ZoomMode = Global.C1.Win.C1Preview.ZoomModeEnum.Custom
             m_Preview.AutoZoom = False
