@@ -44,6 +44,13 @@ Public Class ctrlDecimalTests
             Assert.False(PressKey(box.NumericUpDown, "5"c))
             ' "10.00" holds a separator already, so a second one is refused.
             Assert.True(PressKey(box.NumericUpDown, Globalization.NumberFormatInfo.CurrentInfo.NumberDecimalSeparator(0)))
+
+            ' An out-of-range value that reaches the validation shows its error and keeps the focus.
+            TypeText(box.NumericUpDown, "12")
+            Dim e As New System.ComponentModel.CancelEventArgs
+            GetType(Control).GetMethod("OnValidating", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(box.NumericUpDown, New Object() {e})
+            Assert.True(e.Cancel)
+            Assert.Equal("Value > Expected maximum", box.ErrorProvider.GetError(box.NumericUpDown))
         End Using
     End Sub
 

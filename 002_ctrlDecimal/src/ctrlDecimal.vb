@@ -52,7 +52,8 @@ Public Class ctrlDecimal
                     Throw New Exception("Value > Expected maximum")
                 End If
             End If
-        Catch ex As Exception
+        Catch ex As SystemException
+            ' Only a failed parse (format or overflow) lands here; the range messages above pass on.
             Throw New Exception("Non numeric value")
         End Try
     End Sub
@@ -61,13 +62,16 @@ Public Class ctrlDecimal
         Try
             ValidateInput()
         Catch ex As Exception
+            ' The input stays in the box, with its error shown, until it is valid.
+            e.Cancel = True
+            ErrorProvider.SetError(NumericUpDown, ex.Message)
         End Try
     End Sub
 
     Private Sub HandleValidated(ByVal sender As Object, ByVal e As EventArgs) Handles NumericUpDown.Validated
         ErrorProvider.SetError(NumericUpDown, "")
         If NumericUpDown.DecimalPlaces > 0 Then
-            NumericUpDown.Text = String.Format(NumericUpDown.Text, "0:F" + NumericUpDown.DecimalPlaces.ToString())
+            NumericUpDown.Text = String.Format("{0:F" + NumericUpDown.DecimalPlaces.ToString() + "}", NumericUpDown.Value)
             m_ControlEntered = False
         End If
     End Sub
