@@ -13,6 +13,7 @@ Public Class OptionsFileTests
         With g_objOptions.LineNumbers
             s.AppendLine(String.Join("|", .Required, .Reset, .ResetOn, .LineStep))
         End With
+        s.AppendLine(g_objOptions.General.ExcludeFiles & "|" & g_objOptions.Printer.LineSpacing)
         Return s.ToString
     End Function
 
@@ -34,12 +35,23 @@ Public Class OptionsFileTests
             .Fonts.Font("KEYWORD").Size = 12
             .Fonts.Font("KEYWORD").Bold = True
             .Fonts.Font("COMMENT").Foreground = "#123456"
+            .General.ExcludeFiles = "bin" & vbCrLf & "obj"
+            .Printer.LineSpacing = 150
         End With
         Dim changed As String = Snapshot()
         Assert.NotEqual(shipped, changed)
         g_objOptions.SaveOptions()
         g_objOptions.LoadOptions(OptionsFile, True)
         Assert.Equal(changed, Snapshot())
+        Assert.Equal("bin;obj", ReadOption("Options/General", "ExcludeFiles"))
+        ide.DisconnectAddIn()
+
+        ' A margin the file leaves empty takes the default of the file's own measuring system.
+        ide = StartIDE(Sub(xml)
+                           SetOption(xml, "Options/PageLayout/Margins", "MeasuringSystem", "cm")
+                           SetOption(xml, "Options/PageLayout/Margins", "Top", "")
+                       End Sub)
+        Assert.Equal(1D, g_objOptions.PageLayout.Margins.Top)
         ide.DisconnectAddIn()
     End Sub
 

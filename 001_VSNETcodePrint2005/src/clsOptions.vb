@@ -97,8 +97,9 @@ Class clsOptions
 
         If ForceBold Then
 
-            ' FontBold is set on the style held in Styles, so the bold also applies to later
-            ' callers of that style.
+            ' A child of the style held in Styles takes the bold, so later callers of that style
+            ' are not made bold.
+            NewStyle = NewStyle.Children.Add()
             NewStyle.FontBold = True
         End If
 
@@ -274,7 +275,7 @@ Class clsOptions
                 ' Save the Option
                 ' Well we have otu llegal charcters in the string from the listbox
 
-                SaveOption(Key, "ExcludeFiles", .General.ExcludeFiles)
+                SaveOption(Key, "ExcludeFiles", s)
 
             End With
 
@@ -822,7 +823,7 @@ Class clsOptions
 
                         Else
 
-                            Return DefaultValue
+                            Return lValue
 
                         End If
 
@@ -1077,9 +1078,8 @@ Class clsOptions
                     sBreaks = Replace(sBreaks, "", "")
 
                     ' Breaks holds four numbers in parentheses. For example, "(1,0,0,1)" becomes
-                    ' "1,0,0,1," and then five parts, of which parts 0 to 3 are used. The trailing
-                    ' comma makes a short list fail the UBound test instead of throwing.
-                    aBreaks = Split(sBreaks & ",", ",")
+                    ' "1,0,0,1" and then four parts. A shorter list fails the UBound test.
+                    aBreaks = Split(sBreaks, ",")
 
                     If UBound(aBreaks) < 3 Then
 
@@ -1327,6 +1327,7 @@ Class clsOptions
                     '   instead of ".50"   xml load exceptions occur.
                     Dim DefaultMarginSetting As Double
                     Dim DefaultMarginMinimum As Double
+                    .PageLayout.Margins.MeasuringSystem = LoadOption(Key, "MeasuringSystem", "in")
                     If .PageLayout.Margins.MeasuringSystem = "cm" Then
 
                         DefaultMarginSetting = 1.0  ' 1cm
@@ -1342,7 +1343,6 @@ Class clsOptions
                     ' are read.
                     MyCultureInfo = New System.Globalization.CultureInfo(g_objOptions.Culture.Name)
 
-                    .PageLayout.Margins.MeasuringSystem = LoadOption(Key, "MeasuringSystem", "in")
                     ' Passing only a minimum leaves maxValue at -1, so LoadOption applies no range
                     ' to margins.
                     .PageLayout.Margins.Bottom = CDec(LoadOption(Key, "Bottom", DefaultMarginSetting, DefaultMarginMinimum))
@@ -1440,9 +1440,9 @@ Class clsOptions
                     _CSharpIndentSize = getTextEditorProperty("CSharp", "IndentSize", CStr(2))
                     _CSharpIndentStyle = getTextEditorProperty("CSharp", "IndentStyle", CStr(2))
 
-                    _JSharpTabSize = getTextEditorProperty("CSharp", "TabSize", CStr(2))
-                    _JSharpIndentSize = getTextEditorProperty("CSharp", "IndentSize", CStr(2))
-                    _JSharpIndentStyle = getTextEditorProperty("CSharp", "IndentStyle", CStr(2))
+                    _JSharpTabSize = getTextEditorProperty("Visual JSharp", "TabSize", CStr(2))
+                    _JSharpIndentSize = getTextEditorProperty("Visual JSharp", "IndentSize", CStr(2))
+                    _JSharpIndentStyle = getTextEditorProperty("Visual JSharp", "IndentStyle", CStr(2))
 
                     _BasicTabSize = getTextEditorProperty("Basic", "TabSize", CStr(2))
                     _BasicIndentSize = getTextEditorProperty("Basic", "IndentSize", CStr(2))
