@@ -39,6 +39,7 @@ Public Class TocIndexTests
         Assert.StartsWith("Table of Contents", sToc)
         Assert.Matches("\nTwice \{Function\} \.+" & PageOf(doc, "Module1.vb") & "\n", sToc)
         Assert.Matches("\nGreet \{Function\} \.+" & PageOf(doc, "Class1.cs") & "\n", sToc)
+        Assert.Matches("\nShade \{Enum\} \.+" & PageOf(doc, "Util.vb") & "\n", sToc)
         Assert.Equal("Sample", doc.Outlines(0).Text)
         Assert.Equal("VbApp", doc.Outlines(0).Children(0).Text)
         Assert.Empty(m_Boxes.Shown)

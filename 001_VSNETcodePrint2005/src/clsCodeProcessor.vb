@@ -590,7 +590,7 @@ Friend Class clsCodeProcessor
         For Each objElement As CodeElement In Elements
             Select Case objElement.Kind
                 Case vsCMElement.vsCMElementNamespace, vsCMElement.vsCMElementClass, vsCMElement.vsCMElementModule, _
-                     vsCMElement.vsCMElementStruct, vsCMElement.vsCMElementInterface, _
+                     vsCMElement.vsCMElementStruct, vsCMElement.vsCMElementInterface, vsCMElement.vsCMElementEnum, _
                      vsCMElement.vsCMElementFunction, vsCMElement.vsCMElementProperty
                     Dim iLine As Integer = objElement.StartPoint.Line
                     If Not Starts.ContainsKey(iLine) Then Starts.Add(iLine, New List(Of CodeElement))
@@ -630,6 +630,8 @@ Friend Class clsCodeProcessor
             Select Case objElement.Kind
                 Case vsCMElement.vsCMElementNamespace
                     OutputDivider(objCanvas, enDividers.NAMESPACES)
+                Case vsCMElement.vsCMElementEnum
+                    ' An enum is anchored for its table of contents entry only; it has no divider.
                 Case vsCMElement.vsCMElementFunction, vsCMElement.vsCMElementProperty
                     OutputDivider(objCanvas, enDividers.PROCEDURES)
                     If g_objOptions.LineNumbers.ResetOn = enResetLineNumber.RESET_LINE_NUMBER_START_OF_PROCEDURE Then g_LineNumber = 1

@@ -331,7 +331,7 @@ Public Class clsTOC
                     If Not myTocEntry Is Nothing Then
                         myTocEntry.Render = True
                     End If
-                ElseIf (TypeOf myCodeElement Is CodeInterface) Then
+                ElseIf (TypeOf myCodeElement Is CodeInterface) Or (TypeOf myCodeElement Is CodeEnum) Then
                     myTocEntry = CType(m_tocEntries.Item(FullyQualifiedName), tocEntry)
                     If Not myTocEntry Is Nothing Then
                         myTocEntry.Render = True
@@ -610,6 +610,7 @@ Public Class clsTOC
                 OutputTocNode(myOutline, trwSolution, ndxSolution, ndxSolution.Checked, I, False)
 
             End With
+            frmSolutioLoader.Dispose()
         Catch ex As Exception
             ShowError(ex, strErrorMessage)
         End Try

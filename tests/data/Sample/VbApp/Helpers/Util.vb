@@ -5,4 +5,9 @@ Public Class Util
 
 	Public Shared Sub zeta()
 	End Sub
+
+	Public Enum Shade
+		Light
+		Dark
+	End Enum
 End Class
