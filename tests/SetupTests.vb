@@ -22,6 +22,15 @@ Public Class SetupTests
             Assert.False(File.Exists(deployed))
             Assert.False(Directory.Exists(dataFolder))
             Assert.Empty(boxes.Shown)
+
+            ' Without the add-in file beside the assembly, Install fails, so the installation is rolled back.
+            Dim source As String = Path.Combine(Path.GetDirectoryName(addinDll), "VSNETcodePrint2005 - To Deploy.Addin")
+            File.Move(source, source & ".away")
+            Try
+                Assert.Throws(Of Configuration.Install.InstallException)(Sub() setup.Install(New Hashtable))
+            Finally
+                File.Move(source & ".away", source)
+            End Try
         End Using
     End Sub
 

@@ -58,8 +58,8 @@ Imports System.Environment
     ''' <summary>
     ''' Writes the installed assembly path into the deployable .Addin file beside the assembly, then
     ''' copies it into the user's Addins folder. Any failure, including the InstallException thrown
-    ''' below, ends in the outer Catch and is reported through ShowError. It does not reach the
-    ''' caller.
+    ''' below, ends in the outer Catch, is reported through ShowError and is thrown on to the
+    ''' caller, so the installation is rolled back.
     ''' </summary>
     Public Overrides Sub Install(ByVal stateSaver As System.Collections.IDictionary)
 
@@ -141,6 +141,7 @@ Imports System.Environment
 
         Catch ex As Exception
             ShowError(ex, g_objTrace.Context)
+            Throw
         End Try
 
     End Sub
@@ -164,7 +165,7 @@ Imports System.Environment
             Dim fileAddin As System.IO.FileInfo = New System.IO.FileInfo(strAddinFileName)
 
             ' Get addin filename from saved state
-            strAddinFileName = savedState("AddinFileName").ToString
+            strAddinFileName = CStr(savedState("AddinFileName"))
 
             ' Log the addins filename
             g_objTrace.LogTrace("Addins filename = '" & strAddinFileName & "'")
