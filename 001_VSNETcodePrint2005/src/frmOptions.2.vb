@@ -61,7 +61,7 @@ Partial Public Class frmOptions
             e.Graphics.DrawRectangle(sysPen, rect)
         Else
             ' An unselected item gets a white frame drawn where the gray selection frame would be.
-            e.Graphics.DrawRectangle(New Drawing.Pen(Color.White), rect)
+            e.Graphics.DrawRectangle(Pens.White, rect)
         End If
 
         ' The second inset keeps the sample line inside the frame. The 96 x 16 frame becomes 88 x
@@ -76,6 +76,8 @@ Partial Public Class frmOptions
         Y2 = Y1
 
         e.Graphics.DrawLine(objPen, X1, Y1, X2, Y2)
+        sysPen.Dispose()
+        objPen.Dispose()
 
         e.DrawFocusRectangle()
     End Sub
@@ -184,9 +186,8 @@ Partial Public Class frmOptions
             If Not g_LoadingOptions Then
                 If Not g_LoadingFonts Then
 
-                    ' When no font is selected the loop never runs and objFont stays Nothing, so
-                    ' the IndividuallySet test below throws. The Catch then reports it through
-                    ' ShowError.
+                    ' When no font is selected the loop never runs and objFont stays Nothing. The
+                    ' size then flows down to every font that is not individually set.
                     objFont = Nothing
 
                     ' Loop through each item in the Items Selected Collection in the Fonts listbox
@@ -198,7 +199,7 @@ Partial Public Class frmOptions
                         objFont.Size = cboFontSize.Text
                     Next
                     'flow down to fonts that are not individually set
-                    If Not objFont.IndividuallySet Then
+                    If objFont Is Nothing OrElse Not objFont.IndividuallySet Then
                         For i = 1 To m_FontKeys.Count
                             objOtherFont = g_objOptions.Fonts.Font(m_FontKeys.Item(i))
 
@@ -250,7 +251,7 @@ Partial Public Class frmOptions
         If (e.State And DrawItemState.Selected) <> 0 Then
             e.Graphics.DrawRectangle(sysPen, rect)
         Else
-            e.Graphics.DrawRectangle(New Drawing.Pen(Color.White), rect)
+            e.Graphics.DrawRectangle(Pens.White, rect)
         End If
 
         rect.Inflate(-4, -4)
@@ -261,6 +262,8 @@ Partial Public Class frmOptions
         Y2 = Y1
 
         e.Graphics.DrawLine(objPen, X1, Y1, X2, Y2)
+        sysPen.Dispose()
+        objPen.Dispose()
 
         e.DrawFocusRectangle()
     End Sub

@@ -402,6 +402,7 @@ Partial Public Class frmOptions
         Dim i As Integer
         Dim prtSize As System.Drawing.Printing.PaperSize
         Dim SelectedSize As clsMultipleValues
+        Dim ConfiguredKind As System.Drawing.Printing.PaperKind
 
         Try
             g_objTrace.SetContext(COMPONENT_NAME, "DeviceChanged", "")
@@ -423,8 +424,9 @@ Partial Public Class frmOptions
                     ' get the available paper sizes
                     Me.cmbPaperSizes.Items.Clear()
                     ' Assigning each Kind to the document tests it. A size whose assignment throws
-                    ' is reported and left out of the list. After the loop .PaperKind holds the
-                    ' last kind assigned, and that is the entry the following loop selects.
+                    ' is reported and left out of the list. The document's own kind is put back
+                    ' after the loop, and that is the entry the following loop selects.
+                    ConfiguredKind = .PaperKind
                     For Each prtSize In .PaperSizes
                         Try
                             .PaperKind = prtSize.Kind
@@ -433,6 +435,7 @@ Partial Public Class frmOptions
                             MsgBox(exErr.ToString)
                         End Try
                     Next
+                    .PaperKind = ConfiguredKind
                     For i = 0 To Me.cmbPaperSizes.Items.Count - 1
                         SelectedSize = Me.cmbPaperSizes.Items(i)
                         If .PaperKind = SelectedSize.getID Then

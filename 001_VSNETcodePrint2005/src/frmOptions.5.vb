@@ -23,8 +23,8 @@ Partial Public Class frmOptions
         Try
 
             ' Handlers that write back to g_objOptions check this flag and skip while it is set,
-            ' so filling the controls below does not count as a user edit. It is cleared only at
-            ' the end of the Try block.
+            ' so filling the controls below does not count as a user edit. It is cleared at the
+            ' end of the Try block, or when filling them fails.
             g_LoadingOptions = True
 
             'Select the required "print procedure index" option...
@@ -321,6 +321,7 @@ Partial Public Class frmOptions
             End If
 
         Catch ex As Exception
+            g_LoadingOptions = False
             ShowError(ex, l_strMsg)
         End Try
 

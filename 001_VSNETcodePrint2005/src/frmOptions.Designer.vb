@@ -1551,7 +1551,7 @@ Partial Class frmOptions
         '
         'tbLeftAlignBitmap
         '
-        Me.tbLeftAlignBitmap.ImageIndex = 5
+        Me.tbLeftAlignBitmap.ImageIndex = 4
         Me.tbLeftAlignBitmap.Name = "tbLeftAlignBitmap"
         Me.tbLeftAlignBitmap.Tag = "Left"
         '

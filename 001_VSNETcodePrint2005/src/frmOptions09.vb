@@ -37,7 +37,7 @@ Partial Public Class frmOptions
         g_objTrace.SetContext(COMPONENT_NAME, "InitialiseForm", "")
         ' Every handler below returns early while this flag is True, so filling lists, setting
         ' SelectedIndex and ShowOptions do not write options back or redraw the preview. It is
-        ' cleared only at the end of the Try block.
+        ' cleared at the end of the Try block, or when the setup fails.
         g_LoadingOptions = True
 
         ToolTips.SetToolTip(Me.cboFontSize, "Fonts for all items will have same size font")
@@ -389,6 +389,7 @@ Partial Public Class frmOptions
         g_LoadingOptions = False
       Catch ex As Exception
 
+        g_LoadingOptions = False
         ' strProcName is never assigned after its declaration, so the error is reported with an
         ' empty procedure name.
         Main.ShowError(ex, strProcName)
