@@ -92,7 +92,7 @@ Public Class frmAnnounceNewVersion
         Dim field5 As String
         Dim field6 As String
 
-        lblMessage.Text = "Checking for updates..." & 16 & "It may take a while. Please wait..."
+        lblMessage.Text = "Checking for updates..." & vbCrLf & "It may take a while. Please wait..."
         lnkViewVersionHistory.Visible = False
         lnkDownload.Visible = False
         ' Showing the form and pumping messages lets "Checking" appear before the download blocks
@@ -106,7 +106,7 @@ Public Class frmAnnounceNewVersion
 
                 Dim strVersionListFileName As String
                 ' GetTempFileName creates an empty file, which DownloadFile overwrites. It is
-                ' deleted once read.
+                ' deleted once read, or when the download or the reading fails.
                 strVersionListFileName = IO.Path.GetTempFileName
                 Try
                     System.Windows.Forms.Cursor.Current = Cursors.WaitCursor
@@ -119,7 +119,7 @@ Public Class frmAnnounceNewVersion
 
                         sr.Close()
                         IO.File.Delete(strVersionListFileName)
-                        tokens = line.Split(vbCrLf.ToCharArray)
+                        tokens = line.Split(vbCrLf.ToCharArray, StringSplitOptions.RemoveEmptyEntries)
                         System.Windows.Forms.Cursor.Current = Cursors.Default
                         For i = 0 To UBound(tokens)
 
@@ -171,6 +171,8 @@ Public Class frmAnnounceNewVersion
 
                     Catch ex As Exception
                         MsgBox("Failure to obtain version details. ", MsgBoxStyle.Information)
+                    Finally
+                        IO.File.Delete(strVersionListFileName)
                     End Try
 
                 Catch ex As Exception
