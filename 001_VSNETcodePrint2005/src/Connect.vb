@@ -729,11 +729,14 @@ Public Class Connect
             System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.Default
         Catch ex As NullReferenceException
 
+            ShowError(ex, sContext)
+            System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.Default
             g_Initialised = False
             g_InitializingAddin = False
 
         Catch ex As Exception
             ShowError(ex, sContext)
+            System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.Default
             g_Initialised = False
             g_InitializingAddin = False
         End Try
@@ -1028,6 +1031,7 @@ Public Class Connect
     Private Sub HandleRegister()
         Dim frmReg As New frmRegister
         frmReg.ShowDialog()
+        frmReg.Dispose()
     End Sub
 
     Private Sub HandleHelp()
@@ -1041,6 +1045,7 @@ Public Class Connect
         Dim frmAboutBox As New frmAbout
 
         frmAboutBox.ShowDialog()
+        frmAboutBox.Dispose()
     End Sub
     Public WriteOnly Property EnableMenu() As Boolean
         Set(ByVal bValue As Boolean)
@@ -1061,7 +1066,7 @@ Public Class Connect
                     ' Under Option Compare Text this matches the menu caption
                     ' "VS.NETcodePri&nt" regardless of case.
                     If cb.Caption = "VS.NetcodePri&nt" Then
-                        cb.Enabled = True
+                        cb.Enabled = bValue
                         Exit For
                     End If
                 Next cb
