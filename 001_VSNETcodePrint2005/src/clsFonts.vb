@@ -146,11 +146,11 @@ Friend Class clsFonts
 #Region "This overloaded item property allows direct access into the collection"
     Default Public Property Item(ByVal FontFor As String) As clsFont
         Get
-            Return CType(Dictionary.Item(FontFor.ToUpper()), clsFont)
+            Return CType(Dictionary.Item(FontFor.ToUpper(g_enUS)), clsFont)
         End Get
         Set(ByVal Value As clsFont)
             ' Adds the entry if the key is absent. The key need not match Value.FontFor.
-            Dictionary.Item(FontFor.ToUpper()) = Value
+            Dictionary.Item(FontFor.ToUpper(g_enUS)) = Value
         End Set
     End Property
 #End Region

@@ -205,7 +205,7 @@ ErrorHandler:
     End Sub
     Private Function FinaliseRow(ByVal szBuffer As String) As String
         On Error GoTo ErrorHandler
-        If Len(szBuffer) > 2 Then
+        If Len(szBuffer) > 0 Then
             ' Replaces the trailing tab with the row-ending CR.
             Return Mid(szBuffer, 1, Len(szBuffer) - 1) & vbCr
         Else

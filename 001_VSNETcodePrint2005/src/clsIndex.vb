@@ -212,12 +212,18 @@ Public Class clsIndex
                     'check if any messages are in the event queue
                     DoEvents()
 
+                    If g_fCancelPrinting Then
+                        Exit For
+                    End If
                 Next
 
 
                 'check if any messages are in the event queue
                 DoEvents()
 
+                If g_fCancelPrinting Then
+                    Exit For
+                End If
             Next
 
             Exit Sub

@@ -97,9 +97,8 @@ Public Class clsPictures
                 If xPos + Width <= X2 Then
                     .CalcPicture = oBMP
                 End If
-                ' The right edge mirrors X1 across the page. Example: PageWidth 12240 and xPos
-                ' 1440 give X2 = 10800.
-                .X2 = .PageWidth - .X1
+                ' X1 already holds xPos, so the picture is Width wide.
+                .X2 = .X1 + Width
                 ' Y1 already holds yPos, so the picture is Height tall.
                 .Y2 = Y1 + Height
                 .Picture = oBMP
