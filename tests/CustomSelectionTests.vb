@@ -1,6 +1,6 @@
 Imports S1PrintPreviewControl
 
-''' <summary>Issue 9: the Custom Selection tool window (ShowCustomSelectionWindow, ctlCustomSelection).</summary>
+''' <summary>The Custom Selection tool window (ShowCustomSelectionWindow, ctlCustomSelection).</summary>
 Public Class CustomSelectionTests
 
     ''' <summary>The node reached from the solution's node through the texts given.</summary>

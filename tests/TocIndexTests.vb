@@ -2,7 +2,7 @@ Imports C1.C1Preview
 Imports S1PrintPreviewControl
 
 ''' <summary>
-''' Issue 5: the table of contents, procedure index, cover sheet and watermark that the code
+''' The table of contents, procedure index, cover sheet and watermark that the code
 ''' processor lays out around the code (Preview of the current solution through Connect.Exec).
 ''' </summary>
 Public Class TocIndexTests
