@@ -43,15 +43,11 @@ Partial Public Class frmOptions
             Exit Sub
         End If
 
-        Dim bounds As Rectangle = e.Bounds
-        Dim rect As Rectangle = bounds
+        Dim rect As Rectangle = e.Bounds
         Dim width As Single = cboDividerLines.Items.Item(e.Index) / 2
         Dim sysPen As Drawing.Pen = New Drawing.Pen(Color.Gray)
         Dim objPen As Drawing.Pen = New Drawing.Pen(clrDividerLine.Color, width)
-        Dim X1 As Single = bounds.X + 5
-        Dim X2 As Single = bounds.X + bounds.Width - 5
-        Dim Y1 As Single = bounds.Y + (bounds.Height / 2)
-        Dim Y2 As Single = Y1
+        Dim X1, X2, Y1, Y2 As Single
 
         ' The first inset gives the selection frame. For bounds of 100 x 20 this is a 96 x 16
         ' frame.
@@ -68,8 +64,6 @@ Partial Public Class frmOptions
         ' 8, and the line is drawn across its vertical middle.
         rect.Inflate(-4, -4)
 
-        ' The values set when X1, X2, Y1 and Y2 were declared are replaced here, so only the inset
-        ' rectangle decides where the line goes.
         X1 = rect.X
         X2 = rect.X + rect.Width
         Y1 = rect.Y + (rect.Height / 2)
@@ -175,7 +169,6 @@ Partial Public Class frmOptions
         Dim objOtherFont As clsFont
         Dim i As Integer
 
-        Dim enumFont As IDictionaryEnumerator
         Dim strProcName As String = ""
 
         Try
@@ -191,7 +184,6 @@ Partial Public Class frmOptions
                     objFont = Nothing
 
                     ' Loop through each item in the Items Selected Collection in the Fonts listbox
-                    enumFont = g_objOptions.Fonts.GetEnumerator
                     For Each objItem In lstFontFor.SelectedItems()
                         objFont = g_objOptions.Fonts.Font(objItem.getID)
 
@@ -234,16 +226,12 @@ Partial Public Class frmOptions
             Exit Sub
         End If
 
-        Dim bounds As Rectangle = e.Bounds
-        Dim rect As Rectangle = bounds
+        Dim rect As Rectangle = e.Bounds
         ' The listed value is used as the pen width as it stands.
         Dim width As Single = cboLines.Items.Item(e.Index)
         Dim sysPen As Drawing.Pen = New Drawing.Pen(Color.Gray)
         Dim objPen As Drawing.Pen = New Drawing.Pen(clrLines.Color, width)
-        Dim X1 As Single = bounds.X + 5
-        Dim X2 As Single = bounds.X + bounds.Width - 5
-        Dim Y1 As Single = bounds.Y + (bounds.Height / 2)
-        Dim Y2 As Single = Y1
+        Dim X1, X2, Y1, Y2 As Single
 
         ' Same insets as the divider combo: 2 for the frame, then 4 more for the sample line.
         rect.Inflate(-2, -2)
@@ -501,8 +489,8 @@ Partial Public Class frmOptions
 
 #End Region
 
-#Region "Private Methods - chkMonochromePrinting_SelectedIndexChanged"
-    Private Sub chkMonochromePrinting_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles chkMonochromePrinting.CheckedChanged
+#Region "Private Methods - chkMonochromePrinting_CheckedChanged"
+    Private Sub chkMonochromePrinting_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles chkMonochromePrinting.CheckedChanged
         '-----------------------------------------------------------------------------------------------------------
         ' PURPOSE: Sets the default value whenever the checkbox state changes
         '-----------------------------------------------------------------------------------------------------------

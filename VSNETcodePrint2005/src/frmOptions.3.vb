@@ -3,10 +3,6 @@ Option Compare Text
 Partial Public Class frmOptions
     Inherits System.Windows.Forms.Form
 
-#Region " Member Variables & Constants "
-
-#End Region
-
 
 #Region " Settings & Indexing "
 
@@ -174,7 +170,6 @@ Partial Public Class frmOptions
             ' The line-number step and the reset group are enabled only while line numbers are
             ' required.
             Me.txtLineNumberStep.Enabled = g_objOptions.LineNumbers.Required
-            grpResetLineNumbers.Enabled = g_objOptions.LineNumbers.Required
             grpResetLineNumbers.Enabled = g_objOptions.LineNumbers.Required
             UpdatePreview(False, enSupportedLanguages.BASIC)
         End If
@@ -366,15 +361,13 @@ Partial Public Class frmOptions
 
     Private Sub cmdResetDefaultsClick(ByVal sender As Object, ByVal e As System.EventArgs)
         Dim resp As Long
-        Dim strFileName As String
 
         ' Resets every tab, not just the current one, so the user is asked first.
         resp = MsgBox("Would you like to reset ALL the options on every tab to their defaults values?", MsgBoxStyle.YesNo + MsgBoxStyle.Question)
         If resp = MsgBoxResult.Yes Then
-            strFileName = getDataFilesPath() & "\DefaultOptions.xml"
             ' Controls and preview are refreshed only when LoadOptions returns True. Otherwise the
             ' form is left as it was.
-            If g_objOptions.LoadOptions(strFileName, False) Then
+            If g_objOptions.LoadOptions(getDataFilesPath() & "\DefaultOptions.xml", False) Then
                 ShowOptions()
                 UpdatePreview(False, enSupportedLanguages.BASIC)
             End If
@@ -401,7 +394,7 @@ Partial Public Class frmOptions
         Dim colPrinters As Collection
         Dim i As Integer
         Dim prtSize As System.Drawing.Printing.PaperSize
-        Dim SelectedSize As clsMultipleValues
+        Dim objSize As clsMultipleValues
         Dim ConfiguredKind As System.Drawing.Printing.PaperKind
 
         Try
@@ -437,8 +430,8 @@ Partial Public Class frmOptions
                     Next
                     .PaperKind = ConfiguredKind
                     For i = 0 To Me.cmbPaperSizes.Items.Count - 1
-                        SelectedSize = Me.cmbPaperSizes.Items(i)
-                        If .PaperKind = SelectedSize.getID Then
+                        objSize = Me.cmbPaperSizes.Items(i)
+                        If .PaperKind = objSize.getID Then
                             Me.cmbPaperSizes.SelectedIndex = i
                             Exit For
                         End If
@@ -454,7 +447,7 @@ Partial Public Class frmOptions
 
 #End Region
 
-#Region " Indentation "
+#Region " Paper Size "
     Private Sub cmbPaperSizesSelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs)
 
         Dim objSelected As clsMultipleValues
@@ -480,7 +473,7 @@ Partial Public Class frmOptions
 
 
     Private Sub cmdbmFormBitmapDirectoryClick(ByVal sender As System.Object, ByVal e As System.EventArgs)
-        Dim strFileName As String = ""
+        Dim strFolder As String = ""
 
         With Me.dlgBrowseFolder
             .Description = "Please select a folder that contains the bitmaps"
@@ -488,14 +481,14 @@ Partial Public Class frmOptions
             ' The browser opens at the directory currently stored.
             .SelectedPath = g_objOptions.Bitmaps.Directory
             If .ShowDialog = DialogResult.OK Then
-                strFileName = .SelectedPath
+                strFolder = .SelectedPath
             End If
         End With
-        ' A cancelled dialog leaves strFileName empty, so the stored directory and text box change
+        ' A cancelled dialog leaves strFolder empty, so the stored directory and text box change
         ' only on OK.
-        If Not (strFileName = "") Then
-            Me.txtbmformbitmapsdirectory.Text = strFileName
-            g_objOptions.Bitmaps.Directory = strFileName
+        If Not (strFolder = "") Then
+            Me.txtbmformbitmapsdirectory.Text = strFolder
+            g_objOptions.Bitmaps.Directory = strFolder
         End If
 
     End Sub
@@ -511,7 +504,7 @@ Partial Public Class frmOptions
 #End Region
 
 #Region " Fonts "
-    Private Sub chkUseEditorFonts_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles chkUseEditorFonts.CheckedChanged
+    Private Sub chkUseEditorFonts_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles chkUseEditorFonts.CheckedChanged
         If Not g_LoadingOptions Then
             ' The option is stored before the fonts are reloaded.
             g_objOptions.General.UseEditorFonts = Me.chkUseEditorFonts.Checked

@@ -1,15 +1,7 @@
 Option Compare Text
 
-#Region " Imports "
-
-
-#End Region
-
 Partial Public Class frmOptions
     Inherits System.Windows.Forms.Form
-#Region " Windows Form Designer generated code "
-
-#End Region
 
     ''' <summary>
     ''' Converts the four margin controls into the unit now held in Margins.MeasuringSystem, then
@@ -360,8 +352,6 @@ Partial Public Class frmOptions
     End Sub 'ResetLineNumbersChanged
 
     Private Sub SetDevice(ByVal v As String)
-        If v = "" Then
-        End If
         cmbDevice.SelectedItem = v
     End Sub 'SetDevice
 
@@ -371,9 +361,6 @@ Partial Public Class frmOptions
     ''' </summary>
     Private Sub SetMeasuringSystem(ByVal v As String)
         Dim idx As Integer
-        Dim SelectedIndex As Integer
-
-        SelectedIndex = 0
         For idx = 0 To cboMeasuringSystem.Items.Count - 1
             Dim o As clsMultipleValues
             o = cboMeasuringSystem.Items.Item(idx)
@@ -399,9 +386,6 @@ Partial Public Class frmOptions
     ''' </summary>
     Private Sub SetPaperKind(ByVal v As System.Drawing.Printing.PaperKind)
         Dim idx As Integer
-        Dim SelectedIndex As Integer
-
-        SelectedIndex = 0
         For idx = 0 To cmbPaperSizes.Items.Count - 1
             Dim o As clsMultipleValues
             o = cmbPaperSizes.Items.Item(idx)

@@ -66,7 +66,7 @@ Partial Public Class frmOptions
 	Private Const COMPONENT_NAME As String = "frmOptions"
 
 #End Region
-#Region  "Not Yet Migrated Items"
+#Region  "Tree Selection"
 
 	''' <summary>
 	''' The field is Nothing until a node has been selected. A node later removed from its tree
@@ -76,10 +76,10 @@ Partial Public Class frmOptions
 
 #End Region
 
-#Region  "Private Constants"
+#Region  "Private Fields"
 
 
-#Region "Module Level Constants"
+#Region "Module Level Fields"
 
 	''' <summary>
 	''' This is a Microsoft.VisualBasic.Collection, so indexes start at 1. Keys compare without
@@ -89,23 +89,13 @@ Partial Public Class frmOptions
 	Private m_FontKeys As New Collection
 
 	''' <summary>
-	''' This String starts as Nothing, not an empty string. Under Option Compare Text, = comparisons
-	''' in this file ignore case, and Nothing compares equal to "".
-	''' </summary>
-	Private m_LaclsFontName As String
-	''' <summary>
 	''' This Boolean starts as False until code sets it.
 	''' </summary>
 	Private m_LoadingDivider As Boolean
 	''' <summary>
 	''' True while UpdatePreview draws, so a redraw asked for from inside that drawing is skipped.
 	''' </summary>
-	Private m_UpdatePreview As Boolean
-	''' <summary>
-	''' Same Collection rules as m_FontKeys apply: indexes start at 1, keys ignore case, and a
-	''' duplicate or missing key throws. Unlike m_FontKeys, it stays Nothing until it is assigned.
-	''' </summary>
-	Private m_colSource As Collection
+	Private m_UpdatingPreview As Boolean
 
 #End Region
 

@@ -19,9 +19,8 @@ Partial Public Class frmOptions
       Dim newNode As TreeNode
 
 
-      Dim strTempFont As String
 
-      Dim cfTemp As InstalledFontCollection
+      Dim objInstalledFonts As InstalledFontCollection
       Dim lngFont As Integer
 
       Dim strValue As String
@@ -262,13 +261,11 @@ Partial Public Class frmOptions
 
         ValidateMargins()
 
-        cfTemp = New InstalledFontCollection
-
-        strTempFont = ""
+        objInstalledFonts = New InstalledFontCollection
 
         cboFontName.Items.Clear()
-        For lngFont = 0 To cfTemp.Families.Length - 1
-            cboFontName.Items.Add(cfTemp.Families(lngFont).Name)
+        For lngFont = 0 To objInstalledFonts.Families.Length - 1
+            cboFontName.Items.Add(objInstalledFonts.Families(lngFont).Name)
         Next lngFont
 
         With lstDividerFor

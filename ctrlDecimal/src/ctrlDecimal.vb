@@ -78,11 +78,9 @@ Public Class ctrlDecimal
 
     Private Sub NumericUpDown_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles NumericUpDown.KeyPress
         ErrorProvider.SetError(NumericUpDown, "")
-        Dim pressKeyChar As Char = e.KeyChar
         Dim idx As Integer
 
-
-        Select Case pressKeyChar
+        Select Case e.KeyChar
             ' Negative and grouped input cannot be typed. This case comes first, so a group sign
             ' equal to the decimal sign is always blocked.
             Case m_NegativeSign, m_GroupSeparator
