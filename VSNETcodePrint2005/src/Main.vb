@@ -432,7 +432,7 @@ Friend Module Main
     End Function
 
     ''' <summary>
-    ''' The value of a header or footer macro (frmOptions09 lists them) for the current solution,
+    ''' The value of a header or footer macro (InitialiseForm lists them) for the current solution,
     ''' project and project item. Page Number becomes the print library's page tag.
     ''' </summary>
     Friend Function GetMacroValue(ByVal Macro As String) As String
