@@ -24,7 +24,7 @@ Public Class Connect
 
     Private WithEvents CheckRegistration As clsChabiWala
 
-    Const MY_COMMAND_NAME As String = "VS.NETcodePrint"
+    Const PRODUCT_DISPLAY_NAME As String = "VS.NETcodePrint"
 
     Private m_CodeWindowCommandBarControl As CommandBarControl
     Const COMPONENT_NAME As String = "clsConnect"
@@ -41,19 +41,17 @@ Public Class Connect
     Private m_ProductCode As en_PRODUCT_CODES
 
     Private m_ApplicationObject As EnvDTE80.DTE2
-    Private m_AddInInstance As EnvDTE.AddIn
 
     Private m_cbbShowToolbar As Microsoft.VisualStudio.CommandBars.CommandBarButton
 
     Private m_MyMenuCommandBarControl As Microsoft.VisualStudio.CommandBars.CommandBarControl
 
-    Private oLevel1CommanBarPopup As CommandBarPopup = Nothing
+    Private oLevel1CommandBarPopup As CommandBarPopup = Nothing
 
     Private WithEvents oPrintWhat As CommandBarComboBox
 
     Private Function CreateToolbar() As Boolean
         Const SUBNAME As String = "CreateToolbar"
-        Dim sContext As String = ""
         Try
             g_objTrace.SetContext(COMPONENT_NAME, SUBNAME, "")
 
@@ -72,8 +70,6 @@ Public Class Connect
                     Exit For
                 End If
             Next ct
-
-            sContext = "Create the Toolbar"
 
             Dim colCmdBars As CommandBars = DirectCast(g_Application.CommandBars, CommandBars)
             ' The final True makes the toolbar temporary, so the host does not save it. Its
@@ -106,8 +102,7 @@ Public Class Connect
             ' order of these calls is the left-to-right order on the toolbar.
             Dim cbb_Options As CommandBarButton = DirectCast(c.AddControl(g_objToolbar, g_objToolbar.Controls.Count + 1), Microsoft.VisualStudio.CommandBars.CommandBarButton)
 
-            sContext = "Add toolbar button - PrintWhat"
-            c = AddMenuEntry("PrintWhat", "Print What?", "Print what?", 837)
+            AddMenuEntry("PrintWhat", "Print What?", "Print what?", 837)
             oPrintWhat = DirectCast(g_objToolbar.Controls.Add(MsoControlType.msoControlComboBox, Missing.Value, Missing.Value, Missing.Value, Missing.Value), Microsoft.VisualStudio.CommandBars.CommandBarComboBox)
             With oPrintWhat
                 .Style = MsoComboStyle.msoComboNormal
@@ -175,7 +170,6 @@ Public Class Connect
         Const MENUBAR As String = "MenuBar"
 
         Dim bDeleteAll As Boolean
-        Dim sName As String = ""
         Dim sCaption As String
         Dim sDivider As String
         Dim iFaceId As Integer
@@ -183,11 +177,11 @@ Public Class Connect
         Dim sbuf As String
         Dim cbc As CommandBarControl
         Dim cbs As CommandBars
-        Dim m_menuBar As CommandBar
+        Dim cbMenuBar As CommandBar
         Dim sCommand() As String
         Dim cbb As CommandBarButton
         Dim cb As CommandBarPopup
-        Dim sName1 As String
+        Dim sCommandName As String
         Dim iMenuLevel As Integer
         Dim sSplit() As String
         Dim iRow As Integer
@@ -206,9 +200,9 @@ Public Class Connect
             bDeleteAll = True
 
             cbs = DirectCast(DirectCast(g_ApplicationObject, EnvDTE._DTE).CommandBars, CommandBars)
-            m_menuBar = cbs.Item(MENUBAR)
+            cbMenuBar = cbs.Item(MENUBAR)
 
-            For Each cbc In m_menuBar.Controls
+            For Each cbc In cbMenuBar.Controls
                 ' An old popup with this caption is deleted first so that the rebuilt menu
                 ' does not appear twice.
                 If cbc.Caption.ToLower = "vs.netcodepri&nt" Then
@@ -345,7 +339,7 @@ Public Class Connect
                     If m_Menu(iRow, 0) = "" Then Exit For
                     iMenuLevel = Integer.Parse(Trim(m_Menu(iRow, 0)))
                     sCaption = Trim(m_Menu(iRow, 1))
-                    sName1 = Trim(m_Menu(iRow, 2))
+                    sCommandName = Trim(m_Menu(iRow, 2))
                     sDivider = Trim(m_Menu(iRow, 3))
                     sFaceId = Trim(m_Menu(iRow, 4))
 
@@ -366,7 +360,7 @@ Public Class Connect
                     g_objTrace.LogTrace("Row = " & iRow.ToString)
                     g_objTrace.LogTrace("  MenuLevel =" & iMenuLevel)
                     g_objTrace.LogTrace("  Caption   =" & sCaption)
-                    g_objTrace.LogTrace("  Parameter =" & sName1)
+                    g_objTrace.LogTrace("  Parameter =" & sCommandName)
                     g_objTrace.LogTrace("  Divider   =" & sDivider)
                     g_objTrace.LogTrace("  FaceId    =" & iFaceId)
 
@@ -377,20 +371,20 @@ Public Class Connect
                             ' The final True makes the popup temporary, so it is not kept in
                             ' the host's saved command bar layout and is rebuilt on every
                             ' connection.
-                            m_MyMenuCommandBarControl = m_menuBar.Controls.Add(MsoControlType.msoControlPopup, _
+                            m_MyMenuCommandBarControl = cbMenuBar.Controls.Add(MsoControlType.msoControlPopup, _
                                                                                Type.Missing, _
                                                                                 Type.Missing, _
                                                                                 Type.Missing, _
                                                                                 True)
 
                             g_objTrace.LogTrace("  Level 1: Cast it to CommandBarPopup")
-                            oLevel1CommanBarPopup = CType(m_MyMenuCommandBarControl, CommandBarPopup)
+                            oLevel1CommandBarPopup = CType(m_MyMenuCommandBarControl, CommandBarPopup)
                             g_objTrace.LogTrace("  Level 1: Set the caption")
-                            oLevel1CommanBarPopup.Caption = sCaption
+                            oLevel1CommandBarPopup.Caption = sCaption
                             g_objTrace.LogTrace("  Level 1: Set the name")
                             ' Naming the popup's command bar after the level 1 parameter lets
                             ' the bar be told apart from the host's own bars.
-                            oLevel1CommanBarPopup.CommandBar.Name = sName1
+                            oLevel1CommandBarPopup.CommandBar.Name = sCommandName
 
                             g_objTrace.LogTrace("  Level 1: Make it visible")
                             m_MyMenuCommandBarControl.Visible = True
@@ -406,14 +400,14 @@ Public Class Connect
                             ' level 3 row must therefore come after a level 2 row that is
                             ' followed by level 3 rows.
                             If iNextMenuLevel = 3 Then
-                                g_objTrace.LogTrace("  Level 2: Create CommandBarPopup: Parameter='" & sName1 & "', Caption= '" & sCaption & "'")
-                                cb = AddSubMenu(oLevel1CommanBarPopup, sName1, sCaption)
+                                g_objTrace.LogTrace("  Level 2: Create CommandBarPopup: Parameter='" & sCommandName & "', Caption= '" & sCaption & "'")
+                                cb = AddSubMenu(oLevel1CommandBarPopup, sCommandName, sCaption)
 
                                 ' CompareTo is a case-sensitive culture comparison, so a
                                 ' divider column is only honoured when it says TRUE in
                                 ' capitals.
                                 If sDivider.CompareTo("TRUE") = 0 Then cb.BeginGroup = True
-                                cb.Parameter = sName1
+                                cb.Parameter = sCommandName
 
                                 cbb = Nothing
                             Else
@@ -423,7 +417,7 @@ Public Class Connect
                                 ' while the toolbar option is on and 0 while it is off, and
                                 ' the same pair is used wherever the toolbar is toggled.
                                 If sFaceId <> "" Then
-                                    If sName1 = "VSNETcodePrint2005_ShowToolbar" Then
+                                    If sCommandName = "VSNETcodePrint2005_ShowToolbar" Then
                                         If g_objOptions.Toolbar.Visible Then
                                             iFaceId = 990
                                         Else
@@ -432,19 +426,19 @@ Public Class Connect
                                     End If
                                 End If
 
-                                Dim cmd As EnvDTE.Command = AddMenuEntry(sName1, sCaption, "", iFaceId)
+                                Dim cmd As EnvDTE.Command = AddMenuEntry(sCommandName, sCaption, "", iFaceId)
 
-                                cbc = DirectCast(cmd.AddControl(oLevel1CommanBarPopup.CommandBar, oLevel1CommanBarPopup.CommandBar.Controls.Count + 1), Microsoft.VisualStudio.CommandBars.CommandBarControl)
+                                cbc = DirectCast(cmd.AddControl(oLevel1CommandBarPopup.CommandBar, oLevel1CommandBarPopup.CommandBar.Controls.Count + 1), Microsoft.VisualStudio.CommandBars.CommandBarControl)
                                 cbb = DirectCast(cbc, CommandBarButton)
                                 If sDivider.CompareTo("TRUE") = 0 Then cbb.BeginGroup = True
 
-                                If sName1 = "VSNETcodePrint2005_ShowToolbar" Then
+                                If sCommandName = "VSNETcodePrint2005_ShowToolbar" Then
                                     ' m_cbbShowToolbar is only set by this row. The code after
                                     ' the loop, OnStartupComplete and HandleShowToolbar all
                                     ' use it without a Nothing check.
                                     m_cbbShowToolbar = cbb
                                 End If
-                                cbb.Parameter = sName1
+                                cbb.Parameter = sCommandName
                             End If
 
 
@@ -452,12 +446,12 @@ Public Class Connect
 
                             g_objTrace.LogTrace("  Level 3: Create CommandBarButton for '" & sCaption & "'")
 
-                            Dim cmd As EnvDTE.Command = AddMenuEntry(sName1, sCaption, "", iFaceId)
+                            Dim cmd As EnvDTE.Command = AddMenuEntry(sCommandName, sCaption, "", iFaceId)
 
                             cbc = DirectCast(cmd.AddControl(cb.CommandBar, cb.CommandBar.Controls.Count + 1), Microsoft.VisualStudio.CommandBars.CommandBarControl)
                             cbb = DirectCast(cbc, CommandBarButton)
                             If sDivider.CompareTo("TRUE") = 0 Then cbb.BeginGroup = True
-                            cbb.Parameter = sName1
+                            cbb.Parameter = sCommandName
 
                     End Select
                 Next iRow
@@ -491,7 +485,6 @@ Public Class Connect
     End Sub
     Public Sub OnStartupComplete(ByRef custom As System.Array) Implements Extensibility.IDTExtensibility2.OnStartupComplete
         Const METHOD_NAME As String = "OnStartupComplete"
-        Dim sContext As String = ""
 
         Try
             g_objTrace.SetContext(COMPONENT_NAME, METHOD_NAME, "")
@@ -526,7 +519,6 @@ Public Class Connect
             System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.WaitCursor
 
             m_ApplicationObject = DirectCast(application, EnvDTE80.DTE2)
-            m_AddInInstance = DirectCast(addInInst, EnvDTE.AddIn)
             ' g_Initialised is set before the host version check, so the early exits below
             ' leave it True; the host version check sets it False.
             g_LoadingOptions = True
@@ -537,7 +529,6 @@ Public Class Connect
             g_objDTE = DirectCast(application, EnvDTE.DTE)
             g_ApplicationObject = DirectCast(application, EnvDTE.DTE)
             g_Application = m_ApplicationObject
-            g_AddinInstance = addInInst
 
             g_Initialised = True
 
@@ -547,7 +538,7 @@ Public Class Connect
             ' used in earlier versions such as VS 2003. Earlier versions have their own add-in project
             ' frmPurchase shows the product's name and version, not set yet.
             If Not DirectCast(g_objDTE, EnvDTE._DTE).Version.StartsWith("8") Then
-                g_ProductDisplayName = MY_COMMAND_NAME
+                g_ProductDisplayName = PRODUCT_DISPLAY_NAME
                 g_ProductVersion = String.Format("Version {0}", System.Reflection.Assembly.GetExecutingAssembly.GetName.Version)
                 Using frm As New frmPurchase
                     frm.ShowDialog()
@@ -593,7 +584,6 @@ Public Class Connect
                     Dim sVersion As String = CStr(g_objOptions.LoadOption("Options", "Version", "0.0.0", -1, -1))
                     'This might be zero
                     Dim major As Integer = 0
-                    Dim BuildVersion As Integer = asmi.Version.Build
                     Dim Version() As String = sVersion.Split("."c)
                     If Version.Length = 3 AndAlso Not Integer.TryParse(Version(2), major) Then major = 0
 
@@ -661,17 +651,10 @@ Public Class Connect
 
                     sContext = "Get product version"
 
-                    Dim sVSProductName As String
-                    If asmi.Title.Length > 0 Then
-                        sVSProductName = asmi.Title
-                    Else
-                        sVSProductName = System.IO.Path.GetFileNameWithoutExtension(asmi.AssemblyName)
-                    End If
-
                     g_ProductName = asmi.ProductName
                     g_ProductVersion = _
                         String.Format("Version {0}", asmi.Version.ToString())
-                    g_ProductDisplayName = MY_COMMAND_NAME
+                    g_ProductDisplayName = PRODUCT_DISPLAY_NAME
 
                     g_objTrace.LogTrace(g_ProductName & " " & g_ProductVersion)
 
@@ -747,8 +730,6 @@ Public Class Connect
     Public Sub OnDisconnection(ByVal RemoveMode As Extensibility.ext_DisconnectMode, ByRef custom As System.Array) Implements Extensibility.IDTExtensibility2.OnDisconnection
         Const SUBNAME As String = "OnDisconnection"
 
-        Dim sContext As String = ""
-
         Try
             g_objTrace.SetContext(COMPONENT_NAME, SUBNAME, "")
 
@@ -823,7 +804,6 @@ Public Class Connect
     Private Function AddSubMenu(cbParent As CommandBarPopup, name As String, Caption As String) As CommandBarPopup
 
         Const SUBNAME As String = "AddSubMenu"
-        Dim sContext As String = ""
         AddSubMenu = Nothing
         Try
             g_objTrace.SetContext(COMPONENT_NAME, SUBNAME, "")
@@ -841,7 +821,6 @@ Public Class Connect
                                   Tooltip As String, _
                                   FaceId As Integer) As EnvDTE.Command
         Const SUBNAME As String = "AddMenuEntry"
-        Dim sContext As String = ""
 
         AddMenuEntry = Nothing
 
@@ -861,15 +840,9 @@ Public Class Connect
             If AddMenuEntry Is Nothing Then
                 g_objTrace.LogTrace("Add command '" & Name & "' with Caption '" & Caption & "'")
 
-                If FaceId = 0 Then
-                    ' Passing True for MSOButton makes FaceId an Office built-in icon number.
-                    AddMenuEntry = DirectCast(DirectCast(g_objDTE, EnvDTE._DTE).Commands, EnvDTE.Commands). _
-                           AddNamedCommand(g_objAddIn, Name, Caption, Tooltip, True, 0, Nothing, 16)
-                Else
-                    AddMenuEntry = DirectCast(DirectCast(g_objDTE, EnvDTE._DTE).Commands, EnvDTE.Commands). _
-                           AddNamedCommand(g_objAddIn, Name, Caption, Tooltip, True, FaceId, Nothing, 16)
-
-                End If
+                ' Passing True for MSOButton makes FaceId an Office built-in icon number.
+                AddMenuEntry = DirectCast(g_objDTE, EnvDTE._DTE).Commands. _
+                       AddNamedCommand(g_objAddIn, Name, Caption, Tooltip, True, FaceId, Nothing, 16)
 
             Else
                 g_objTrace.LogTrace(g_objAddIn.ProgID & "." & Name & " already exists")
@@ -1055,14 +1028,14 @@ Public Class Connect
             Try
                 g_objTrace.SetContext(COMPONENT_NAME, SUBNAME, "")
 
-                Dim m_menuBar As CommandBar
+                Dim cbMenuBar As CommandBar
                 Dim cbs As CommandBars
 
                 cbs = DirectCast(DirectCast(g_ApplicationObject, EnvDTE._DTE).CommandBars, CommandBars)
 
                 ' Get Menu Bar Command Bar.
-                m_menuBar = cbs.Item("MenuBar")
-                For Each cb In m_menuBar.Controls
+                cbMenuBar = cbs.Item("MenuBar")
+                For Each cb In cbMenuBar.Controls
                     ' Under Option Compare Text this matches the menu caption
                     ' "VS.NETcodePri&nt" regardless of case.
                     If cb.Caption = "VS.NetcodePri&nt" Then
@@ -1332,8 +1305,6 @@ Public Class Connect
                     'do nothing
                 End Try
 
-                sContext = "Set RowIndex=-1"
-
                 Try
                     sContext = "Set RowIndex=-1"
                     g_objToolbar.RowIndex = -1
@@ -1365,7 +1336,6 @@ Public Class Connect
 
     Public Sub RemoveAddinMenu()
         Const SUBNAME As String = "RemoveAddinMenu"
-        Dim sContext As String = ""
 
         Try
             g_objTrace.SetContext(COMPONENT_NAME, SUBNAME, "")
@@ -1388,7 +1358,7 @@ Public Class Connect
     End Sub
 
     Private Sub oPrintWhat_Change(ByVal Ctrl As Microsoft.VisualStudio.CommandBars.CommandBarComboBox) Handles oPrintWhat.Change
-        Const SUBNAME As String = "RemoveAddinMenu"
+        Const SUBNAME As String = "oPrintWhat_Change"
         Dim sContext As String = ""
         Try
             g_objTrace.SetContext(COMPONENT_NAME, SUBNAME, "")

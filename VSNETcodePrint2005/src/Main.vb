@@ -308,7 +308,6 @@ Friend Module Main
     Friend g_objDTE As EnvDTE.DTE
     Friend g_ApplicationObject As EnvDTE.DTE
     Friend g_Application As EnvDTE80.DTE2
-    Friend g_AddinInstance As Object
     Friend g_objAddIn As EnvDTE.AddIn
     Friend g_objToolbar As Microsoft.VisualStudio.CommandBars.CommandBar
     Friend g_wndCustomSelection As EnvDTE.Window
