@@ -54,6 +54,7 @@ Imports System.Environment
     ''' Context name passed to the trace so that log lines from this installer can be told apart.
     ''' </summary>
     Const COMPONENT_NAME As String = "clsCustomInstallAction"
+    Const ADDIN_FILENAME_KEY As String = "AddinFileName"
 
     ''' <summary>
     ''' Writes the installed assembly path into the deployable .Addin file beside the assembly, then
@@ -62,9 +63,6 @@ Imports System.Environment
     ''' caller, so the installation is rolled back.
     ''' </summary>
     Public Overrides Sub Install(ByVal stateSaver As System.Collections.IDictionary)
-
-        Const ADDIN_FILENAME_KEY As String = "AddinFileName"
-        Dim nodeName As String = ""
 
         Try
             ' Set the context
@@ -81,10 +79,9 @@ Imports System.Environment
             ' Load.
             xmlAddInFile.XmlResolver = Nothing
 
-            Dim strAddInFolder As String = ""
             ' The folder sits under the current user's My Documents, so the add-in is deployed for
             ' the installing user only.
-            strAddInFolder = Path.Combine(Environment.GetFolderPath(SpecialFolder.MyDocuments), "Visual Studio 2005\Addins")
+            Dim strAddInFolder As String = Path.Combine(Environment.GetFolderPath(SpecialFolder.MyDocuments), "Visual Studio 2005\Addins")
             g_objTrace.LogTrace("Addins folder name ='" & strAddInFolder & "'")
 
             Dim dirAddin As DirectoryInfo = New DirectoryInfo(strAddInFolder)
@@ -107,7 +104,6 @@ Imports System.Environment
 
             Try
                 ' Modify the Addin assembly location
-                nodeName = "Load file"
                 g_objTrace.LogTrace("Load the Addin file '" & fileAddin.FullName & "'")
                 xmlAddInFile.Load(fileAddin.FullName)
                 ' Item returns Nothing if the Extensibility or Addin element is missing. The loop
@@ -120,7 +116,6 @@ Imports System.Environment
                         Exit For
                     End If
                 Next
-                nodeName = "Save"
 
                 ' Save addin to the folder early as possible
                 xmlAddInFile.Save(fileAddin.FullName)
@@ -128,7 +123,6 @@ Imports System.Environment
                 ' Save the state of the install
                 ' Save addin filename
                 Dim addinFileName As String = Path.Combine(strAddInFolder, Path.GetFileNameWithoutExtension(asm.Location) & " - To Deploy.Addin")
-                ' The key must match the "AddinFileName" literal that Uninstall reads back.
                 stateSaver.Add(ADDIN_FILENAME_KEY, addinFileName)
 
                 ' Finally copy the file to the VS.NET Addins folder
@@ -153,19 +147,12 @@ Imports System.Environment
     ''' </summary>
     Public Overrides Sub Uninstall(ByVal savedState As System.Collections.IDictionary)
 
-        Dim nodeName As String = ""
-
         Try
             ' Set the context
             g_objTrace.SetContext(COMPONENT_NAME, "Uninstall", "")
 
-            ' Get addin assembly location
-            Dim asm As System.Reflection.Assembly = System.Reflection.Assembly.GetExecutingAssembly
-            Dim strAddinFileName As String = Path.Combine(Path.GetDirectoryName(asm.Location), Path.GetFileNameWithoutExtension(asm.Location) & " - To Deploy.Addin")
-            Dim fileAddin As System.IO.FileInfo = New System.IO.FileInfo(strAddinFileName)
-
             ' Get addin filename from saved state
-            strAddinFileName = CStr(savedState("AddinFileName"))
+            Dim strAddinFileName As String = CStr(savedState(ADDIN_FILENAME_KEY))
 
             ' Log the addins filename
             g_objTrace.LogTrace("Addins filename = '" & strAddinFileName & "'")
@@ -191,14 +178,14 @@ Imports System.Environment
             ' Delete the template
             If FolderExists(strDataFilesPath) Then
                 ' Delete all the installed file in that location
-                For Each strAddinFileName In Directory.GetFiles(strDataFilesPath)
+                For Each strDataFile As String In Directory.GetFiles(strDataFilesPath)
                     Try
-                        System.IO.File.SetAttributes(strAddinFileName, FileAttributes.Normal)
-                        System.IO.File.Delete(strAddinFileName)
-                        g_objTrace.LogTrace("'" & strAddinFileName & "' deleted")
+                        System.IO.File.SetAttributes(strDataFile, FileAttributes.Normal)
+                        System.IO.File.Delete(strDataFile)
+                        g_objTrace.LogTrace("'" & strDataFile & "' deleted")
                     Catch ex As Exception
                         ' Ignore errors deleting files
-                        g_objTrace.LogTrace("Failure to delete file '" & strAddinFileName & "'. Error=" & Err.Description)
+                        g_objTrace.LogTrace("Failure to delete file '" & strDataFile & "'. Error=" & Err.Description)
                     End Try
                 Next
 

@@ -17,40 +17,35 @@ Imports System.Xml
         MyBase.Install(stateSaver)
 
         Dim objAssembly As System.Reflection.Assembly = System.Reflection.Assembly.GetExecutingAssembly
-        Dim objInfoDesk As DirectoryInfo
-        Dim szFil1 As String = My.Computer.FileSystem.SpecialDirectories.Desktop
-        Dim objInfo1 As FileInfo
+        Dim objAddinsFolder As DirectoryInfo
+        Dim szAddinFile As String = My.Computer.FileSystem.SpecialDirectories.Desktop
+        Dim objAddinFile As FileInfo
 
-        Dim szDestTemp As String
-        Dim bOK As Boolean
+        Dim szAddinsFolder As String
 
         Dim xdoc As New Xml.XmlDocument
 
-        Dim nd As XmlNode, xStartPosition As String
-        bOK = False
+        Dim nd As XmlNode
 
-        xStartPosition = ""
-
-        szDestTemp = ""
-        szDestTemp = Path.Combine(My.Computer.FileSystem.SpecialDirectories.MyDocuments, "Visual Studio 2005\Addins")
-        objInfoDesk = New DirectoryInfo(szDestTemp)
+        szAddinsFolder = Path.Combine(My.Computer.FileSystem.SpecialDirectories.MyDocuments, "Visual Studio 2005\Addins")
+        objAddinsFolder = New DirectoryInfo(szAddinsFolder)
         ' Creates the add-in folder when absent, so the CopyTo below has a destination.
-        If objInfoDesk.Exists = False Then
-            Call objInfoDesk.Create()
+        If objAddinsFolder.Exists = False Then
+            Call objAddinsFolder.Create()
         End If
-        szFil1 = System.IO.Path.Combine(System.IO.Path.GetDirectoryName(objAssembly.Location) _
+        szAddinFile = System.IO.Path.Combine(System.IO.Path.GetDirectoryName(objAssembly.Location) _
               , System.IO.Path.GetFileNameWithoutExtension(objAssembly.Location) & " - To Deploy.Addin")
-        objInfo1 = New FileInfo(szFil1)
+        objAddinFile = New FileInfo(szAddinFile)
         ' A missing registration file aborts the whole installation rather than installing an
         ' add-in that never loads.
-        If objInfo1.Exists = False Then
+        If objAddinFile.Exists = False Then
             Throw New System.Configuration.Install.InstallException( _
-              "File '" & szFil1 & "' is not found. Installation will be aborted")
+              "File '" & szAddinFile & "' is not found. Installation will be aborted")
         End If
 
         Try
             xdoc.XmlResolver = Nothing
-            xdoc.Load(objInfo1.FullName)
+            xdoc.Load(objAddinFile.FullName)
             ' Only the first Assembly element under Extensibility/Addin is rewritten. If none
             ' exists, the file is saved and copied unchanged. If either parent element is missing,
             ' the loop fails and installation is aborted.
@@ -61,16 +56,16 @@ Imports System.Xml
                 End If
             Next
 
-            xdoc.Save(objInfo1.FullName)
+            xdoc.Save(objAddinFile.FullName)
             ' The source file is edited in place first, then copied with overwrite, so
             ' reinstalling replaces an earlier copy.
-            objInfo1.CopyTo(Path.Combine(szDestTemp, System.IO.Path.GetFileNameWithoutExtension(objAssembly.Location) _
+            objAddinFile.CopyTo(Path.Combine(szAddinsFolder, System.IO.Path.GetFileNameWithoutExtension(objAssembly.Location) _
                   & " - To Deploy.Addin"), True)
 
 
         Catch ex As Exception
             Throw New System.Configuration.Install.InstallException( _
-              "Failure to process file '" & objInfo1.FullName & "'. Error= " & ex.ToString & ". Installation will be aborted")
+              "Failure to process file '" & objAddinFile.FullName & "'. Error= " & ex.ToString & ". Installation will be aborted")
         End Try
 
     End Sub
