@@ -5,7 +5,7 @@ Friend Class frmAbout
     ''' </summary>
     Private Const COMPONENT_NAME As String = "frmAbout"
 
-    Private Sub Form1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub frmAbout_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         lblProductVersion.Text = g_ProductVersion
         txtLicensedTo.Text = g_objOptions.Registeration.UserName
         Me.Text = g_ProductDisplayName
@@ -25,7 +25,7 @@ Friend Class frmAbout
 
     Private Sub lblWebsite_LinkClicked(ByVal sender As System.Object, ByVal e As System.Windows.Forms.LinkLabelLinkClickedEventArgs) Handles lblWebsite.LinkClicked
         ' The label's text is the address opened, so editing it changes where the link goes.
-        Dim lngResult As Long = ShellExecute(Me.Handle.ToInt32, "Open", lblWebsite.Text, vbNullString, "c:\", 1)
+        ShellExecute(Me.Handle.ToInt32, "Open", lblWebsite.Text, vbNullString, "c:\", 1)
     End Sub
 
     Private Sub lblWarning_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles lblWarning.Click

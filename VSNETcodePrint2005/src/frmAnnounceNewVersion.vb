@@ -13,7 +13,6 @@ Public Class frmAnnounceNewVersion
 
     End Sub
 
-    Private Declare Sub Sleep Lib "kernel32" Alias "Sleep" (ByVal dwMilliseconds As Long)
     Private Sub cmdOK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdOK.Click
         Me.Close()
     End Sub
@@ -43,24 +42,21 @@ Public Class frmAnnounceNewVersion
     ''' throws to the caller.
     ''' </summary>
     Private Function WebSiteIsAvailable(ByVal linkText As String) As Boolean
-        Dim wrTry As Net.WebRequest
-        Dim wrESP As Net.WebResponse
+        Dim wrRequest As Net.WebRequest
+        Dim wrResponse As Net.WebResponse
         Dim uriChecking As Uri
 
         uriChecking = New Uri(linkText)
         Try
-            wrTry = WebRequest.Create(uriChecking)
-            wrESP = wrTry.GetResponse
+            wrRequest = WebRequest.Create(uriChecking)
+            wrResponse = wrRequest.GetResponse
             ' The response is closed without reading its body, so probing the installer URL does
             ' not download it.
-            wrESP.Close()
+            wrResponse.Close()
             WebSiteIsAvailable = True
         Catch
             WebSiteIsAvailable = False
         End Try
-        wrESP = Nothing
-        wrTry = Nothing
-        uriChecking = Nothing
     End Function
 
     ''' <summary>
@@ -84,13 +80,11 @@ Public Class frmAnnounceNewVersion
         Dim tokens As String()
         Dim i As Integer
         Dim prodName As String
-        Dim version As String
+        Dim sBuild As String
         Dim serverVersion As String
-        Dim field2 As String
-        Dim field3 As String
-        Dim field4 As String
-        Dim field5 As String
-        Dim field6 As String
+        Dim sMajor As String
+        Dim sMinor As String
+        Dim sRevision As String
 
         lblMessage.Text = "Checking for updates..." & vbCrLf & "It may take a while. Please wait..."
         lnkViewVersionHistory.Visible = False
@@ -124,8 +118,6 @@ Public Class frmAnnounceNewVersion
                         For i = 0 To UBound(tokens)
 
                             line = tokens(i)
-                            line = line.Replace(vbCr, "")
-                            line = line.Replace(vbLf, "")
                             ' Tabs are removed anywhere in the line, so tab-aligned fields still
                             ' parse.
                             line = line.Replace(vbTab, "")
@@ -141,14 +133,12 @@ Public Class frmAnnounceNewVersion
                             ' failure message.
                             lineToken = line.Split(",".ToCharArray)
                             prodName = lineToken(0)
-                            version = lineToken(1).Trim
-                            field2 = lineToken(2).Trim
-                            field3 = lineToken(3).Trim
-                            field4 = lineToken(4).Trim
-                            field5 = lineToken(5).Trim
-                            field6 = lineToken(6).Trim
+                            sBuild = lineToken(1).Trim
+                            sMajor = lineToken(2).Trim
+                            sMinor = lineToken(4).Trim
+                            sRevision = lineToken(6).Trim
 
-                            serverVersion = field2 & "." & field4 & "." & version & "." & field6
+                            serverVersion = sMajor & "." & sMinor & "." & sBuild & "." & sRevision
 
                             ' The product name is not trimmed. Because of Option Compare Text, it
                             ' must match the assembly name in every character except case.
@@ -159,7 +149,7 @@ Public Class frmAnnounceNewVersion
                                                assemblyInfo.Version.ToString)
                                 Else
                                     lblMessage.Text = String.Format("You are using version {0} and the current version is {1}. You can download the new version, view revision history or visit our web site by clicking on one of the links below." & vbNewLine & vbNewLine & "Please remember to closedown all Visual Studio .NET sessions before installing the new version.", _
-                                               assemblyInfo.Version.ToString, serverVersion.ToString)
+                                               assemblyInfo.Version.ToString, serverVersion)
                                     lnkViewVersionHistory.Visible = True
                                     lnkDownload.Visible = True
                                 End If
@@ -196,13 +186,13 @@ Public Class frmAnnounceNewVersion
 
     Private Sub lnkViewVersionHistory_LinkClicked(ByVal sender As Object, ByVal e As System.Windows.Forms.LinkLabelLinkClickedEventArgs) Handles lnkViewVersionHistory.LinkClicked
         Dim strSiteURL As String
-        Dim strDownloadURL As String
+        Dim strHistoryURL As String
 
         strSiteURL = "http://www.vsaddins.example"
-        strDownloadURL = strSiteURL & "/VSNETcodePrint2005_amendment_history.html"
+        strHistoryURL = strSiteURL & "/VSNETcodePrint2005_amendment_history.html"
 
-        If WebSiteIsAvailable(strDownloadURL) Then
-            Process.Start(strDownloadURL)
+        If WebSiteIsAvailable(strHistoryURL) Then
+            Process.Start(strHistoryURL)
         Else
             Dim strMessage As String
             strMessage = "Unable to connect to the site" & vbCrLf & _
@@ -218,13 +208,11 @@ Public Class frmAnnounceNewVersion
 
     Private Sub lblWebsite_LinkClicked(ByVal sender As Object, ByVal e As System.Windows.Forms.LinkLabelLinkClickedEventArgs) Handles lblWebsite.LinkClicked
         Dim strSiteURL As String
-        Dim strDownloadURL As String
 
         strSiteURL = "http://www.vsaddins.example"
-        strDownloadURL = strSiteURL
 
-        If WebSiteIsAvailable(strDownloadURL) Then
-            Process.Start(strDownloadURL)
+        If WebSiteIsAvailable(strSiteURL) Then
+            Process.Start(strSiteURL)
         Else
             Dim strMessage As String
             strMessage = "Unable to connect to the site" & vbCrLf & _
