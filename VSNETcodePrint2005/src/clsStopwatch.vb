@@ -5,27 +5,20 @@ Imports System.IO
 Imports Microsoft.VisualBasic
 Imports System.Text
 ''' <summary>
-''' Times one section at a time: Start, then LogElaspedTime, which stops the watch, logs the time
+''' Times one section at a time: Start, then LogElapsedTime, which stops the watch, logs the time
 ''' and resets it to zero.
 ''' </summary>
 Public Class clsStopwatch
     Private m_Stopwatch As New Stopwatch
 
     Shared m_TraceCalls As BooleanSwitch
-    Shared m_TraceDetails As TraceSwitch
-    Private m_TraceListener As TextWriterTraceListener
     Friend Sub New()
-        ' File name that you want to write trace output to.
-        m_TraceListener = New TextWriterTraceListener("c:\" + My.Application.Info.AssemblyName + ".log")
         ' AutoFlush is a Shared setting of System.Diagnostics.Trace and applies to every trace
         ' listener in the process.
         Trace.AutoFlush = True
 
         ' Enable\disable following line to activate\deactivate calls and exit tracing.
         m_TraceCalls = New BooleanSwitch("TraceCalls", "Used for tracing procedure calls and exits")
-
-        ' Enable\disable following line to activate\deactivate detailed tracing.
-        m_TraceDetails = New TraceSwitch("TraceDetails", "Used for detailed tracing")
     End Sub
 
     ''' <summary>
@@ -56,7 +49,7 @@ Public Class clsStopwatch
         m_Stopwatch.Start()
     End Sub
 
-    Public Sub LogElaspedTime(ByVal ComponentName As String, ByVal MemberName As String, ByVal TracePoint As String)
+    Public Sub LogElapsedTime(ByVal ComponentName As String, ByVal MemberName As String, ByVal TracePoint As String)
         m_Stopwatch.Stop()
         Dim sb As New StringBuilder
         ' Hours excludes whole days, so a run longer than 24 hours wraps.

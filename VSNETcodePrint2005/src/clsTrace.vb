@@ -4,18 +4,16 @@ Imports System.Diagnostics
 Imports System.IO
 ''' <summary>
 ''' All state lives in Shared fields, so every instance writes the same switches and context. Each
-''' New replaces both switches for the whole program.
+''' New replaces the switch for the whole program.
 ''' </summary>
 Class clsTrace
     Shared m_TraceCalls As BooleanSwitch
-    Shared m_TraceDetails As TraceSwitch
     Shared m_ComponentName As String
     Shared m_MemberName As String
     Shared m_Context As String
 
     Friend Sub New()
         m_TraceCalls = New BooleanSwitch("TraceCalls", "Used for tracing procedure calls and exits")
-        m_TraceDetails = New TraceSwitch("TraceDetails", "Used for detailed tracing")
     End Sub
 
     Friend Property Trace() As Boolean
@@ -57,20 +55,20 @@ Class clsTrace
         ' Every logged message becomes the current context, so Context returns the last line
         ' written, not the last value passed to SetContext.
         m_Context = msg
-        Dim sfile_Writer As StreamWriter = Nothing
+        Dim swLog As StreamWriter = Nothing
         If m_TraceCalls.Enabled Then
             Try
-                sfile_Writer = File.AppendText("c:\vsnetcodeprint.log")
-                sfile_Writer.WriteLine(Now() & " " & m_ComponentName & vbTab & vbTab & m_MemberName & ": " & msg)
-                sfile_Writer.Flush()
+                swLog = File.AppendText("c:\vsnetcodeprint.log")
+                swLog.WriteLine(Now() & " " & m_ComponentName & vbTab & vbTab & m_MemberName & ": " & msg)
+                swLog.Flush()
             Catch ex As Exception
                 MsgBox("File could not be opened or written to." & vbCrLf & _
                     "Please verify that the filename is correct, and that you " & _
                     "have read permissions for the desired directory." & vbCrLf _
                     & vbCrLf & "Exception: " & ex.Message)
             Finally
-                If sfile_Writer IsNot Nothing Then
-                    sfile_Writer.Close()
+                If swLog IsNot Nothing Then
+                    swLog.Close()
                 End If
             End Try
         End If

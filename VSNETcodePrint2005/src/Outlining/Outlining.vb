@@ -8,7 +8,6 @@ Namespace Outlining
     ''' Contains information about single outline.
     ''' </summary>
     <System.Runtime.InteropServices.ComVisible(False)> Public Class Outline
-        Private Const COMPONENT_NAME As String = "Outline"
 
 #Region "Private Fields"
 
@@ -223,14 +222,14 @@ Namespace Outlining
         End Function
 
         'takes StringBuilder sb into which banner will be taken from object
-        'with index=Index from SpOutlinesInfo.dll internal collection.
+        'with index=Index from SpOutlinesInfoLowLevel.dll internal collection.
         'Parameter sb must have correct length, i.e. GetBannerLength(Index) is returned value.
         <System.Runtime.InteropServices.DllImport("SpOutlinesInfoLowLevel.dll", EntryPoint:="GetBanner")> _
      Private Shared Function GetBanner(Index As Integer, <System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.LPWStr)> Banner As System.Text.StringBuilder) As Integer
         End Function
 
         '* GetSpannedText takes StringBuilder sb into which spanned text will be taken
-        'from object with index=Index from SpOutlinesInfo.dll internal collection.
+        'from object with index=Index from SpOutlinesInfoLowLevel.dll internal collection.
         'Parameter sb must have correct length, i.e. GetSpannedTextLength(Index) is
         'returned value.
         <System.Runtime.InteropServices.DllImport("SpOutlinesInfoLowLevel.dll", EntryPoint:="GetSpannedText")> _
@@ -244,7 +243,6 @@ Namespace Outlining
 #Region "Private Fields"
 
         Private ReadOnly _DocumentName As String
-        Dim position As Integer = -1
         ''' <summary>
         ''' Sorted by one-based start line, so enumeration runs from the top of the document down.
         ''' </summary>
@@ -272,11 +270,10 @@ Namespace Outlining
         ''' Initialize collection of instances of type Outline for given Document.
         ''' </summary>
         Public Sub New(ByVal DocumentFullName As String)
-            Dim MethodName As String = ""
             Try
                 ' The trace context is set before any native call, so LogTrace entries from the
                 ' loop are attributed to this component.
-                g_objTrace.SetContext(COMPONENT_NAME, "New", MethodName)
+                g_objTrace.SetContext(COMPONENT_NAME, "New", "")
                 Dim outlinesCnt As Integer, i As Integer, retcode As Integer
                 Dim localStartLine As Integer
                 Dim localEndLine As Integer, bIsExpanded As Boolean, bIsControlledByEditor As Boolean
@@ -396,7 +393,7 @@ Namespace Outlining
             Catch ex As Exception
                 ' Errors are shown here and not rethrown, so the caller always receives an
                 ' instance, and its list may be empty or only partly filled.
-                Main.ShowError(ex, MethodName)
+                Main.ShowError(ex, "")
             End Try
         End Sub
 
