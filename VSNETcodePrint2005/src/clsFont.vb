@@ -6,8 +6,6 @@ Imports System.Drawing
 ''' </summary>
 Friend Class clsFont
 
-    Dim g_enUS As New System.Globalization.CultureInfo("en-US")
-
     ''' <summary>
     ''' Leaves strings Nothing, ID and Size zero and every flag False.
     ''' </summary>

@@ -11,8 +11,6 @@
 Friend Class clsFonts
     Inherits DictionaryBase
 
-    Private COMPONENT_NAME As String = "clsFonts"
-
 #Region "DictionaryBase"
     ' This class inherits from base class DictionaryBase
     ' that in turn implements IDictionary and ICollection
@@ -40,7 +38,7 @@ Friend Class clsFonts
 
         ' A FontFor already present, even in different case, throws ArgumentException. A Nothing
         ' FontFor throws before anything is added.
-        Dictionary.Add(FontFor.ToString.ToUpper(g_enUS), New clsFont(FontFor, ID, DisplayName, FontName, FontSize, _
+        Dictionary.Add(FontFor.ToUpper(g_enUS), New clsFont(FontFor, ID, DisplayName, FontName, FontSize, _
         FontForeground, FontBackground, _
              FontBold, FontItalic, FontUnderlined, IndividuallySet, ASPNETFont))
 
@@ -133,10 +131,10 @@ Friend Class clsFonts
     Public Overrides Function ToString() As String
         Dim tempString As String = ""
 
-        Dim tfDictEnum As IDictionaryEnumerator = CType(Keys.GetEnumerator, IDictionaryEnumerator)
+        Dim KeyEnum As IDictionaryEnumerator = CType(Keys.GetEnumerator, IDictionaryEnumerator)
 
-        Do While tfDictEnum.MoveNext
-            tempString = tempString & tfDictEnum.Key & vbCrLf
+        Do While KeyEnum.MoveNext
+            tempString = tempString & KeyEnum.Key & vbCrLf
         Loop
 
         Return tempString

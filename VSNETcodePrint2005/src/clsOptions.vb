@@ -113,9 +113,9 @@ Class clsOptions
     ''' </summary>
     Friend Sub LoadStyles(ByVal doc As C1.C1Preview.C1PrintDocument)
 
-        ' Convert the Dictionary of fonts to styles that DocoControl can use
+        ' Convert the Dictionary of fonts to styles that C1PrintDocument can use
 
-        Dim NewFont As clsFont
+        Dim objFont As clsFont
         Dim NewStyle As C1.C1Preview.Style
         Dim Ite As IDictionaryEnumerator
 
@@ -125,18 +125,18 @@ Class clsOptions
 
         While Ite.MoveNext
 
-            NewFont = Fonts.Item(Ite.Key)
+            objFont = Fonts.Item(Ite.Key)
 
             NewStyle = doc.Style.Children.Add
 
             With NewStyle
 
-                .FontName = NewFont.Name
-                .FontSize = NewFont.Size
-                .FontItalic = NewFont.Italic
-                .FontBold = NewFont.Bold
-                .FontUnderline = NewFont.Underline
-                .TextColor = TranslateColor(NewFont.Foreground)
+                .FontName = objFont.Name
+                .FontSize = objFont.Size
+                .FontItalic = objFont.Italic
+                .FontBold = objFont.Bold
+                .FontUnderline = objFont.Underline
+                .TextColor = TranslateColor(objFont.Foreground)
 
                 ' In monochrome mode every style prints black, whatever the font's colour.
                 If g_objOptions.Printer.ColorMode = False Then
@@ -284,15 +284,15 @@ Class clsOptions
             With g_objOptions
 
                 Dim s As String
-                Dim hexValue As String
+                Dim sColorText As String
                 ' Color.ToString gives "Color [Name]" for a named colour and "Color [A=.., R=..,
                 ' G=.., B=..]" otherwise. The text between the brackets decides which form is
                 ' saved.
                 s = g_objOptions.Lines.Color.ToString()
 
-                hexValue = Before(After(s, "color ["), "]")
+                sColorText = Before(After(s, "color ["), "]")
 
-                If hexValue.StartsWith("A=") Then
+                If sColorText.StartsWith("A=") Then
 
                     ' Saved as "A,R,G,B". For example, FromArgb(255, 32, 178, 170) is saved as
                     ' "255,32,178,170", while a named colour is saved as its name, such as
@@ -305,7 +305,7 @@ Class clsOptions
 
                 Else
 
-                    SaveOption(Key, "Color", hexValue)
+                    SaveOption(Key, "Color", sColorText)
 
                 End If
 
@@ -546,7 +546,6 @@ Class clsOptions
         Try
 
             g_objTrace.SetContext(COMPONENT_NAME, "SaveDivider", "")
-            Dim divider As stDivider
 
             Dim Key As String
             Dim s As String
@@ -568,8 +567,6 @@ Class clsOptions
                     Key &= "/Procedures"
 
             End Select
-
-            divider = g_objOptions.Dividers(DividerFor)
 
             With g_objOptions
 
@@ -614,7 +611,7 @@ Class clsOptions
 
             Dim FontEnum As IDictionaryEnumerator
             Dim Key As String
-            Dim NewFont As clsFont
+            Dim objFont As clsFont
 
             ' Fonts Enumerations
 
@@ -629,15 +626,15 @@ Class clsOptions
 
                     While FontEnum.MoveNext
 
-                        NewFont = CType(FontEnum.Value, clsFont)
+                        objFont = CType(FontEnum.Value, clsFont)
 
                         ' Each font must already have a Font element with this Name in the file.
                         ' The create path in SaveOption cannot build an element from a key that
                         ' contains a predicate. A name containing an apostrophe would end the
                         ' quoted XPath literal early.
-                        Key = "Options/Fonts/Font[@Name='" & NewFont.FontFor & "']"
+                        Key = "Options/Fonts/Font[@Name='" & objFont.FontFor & "']"
 
-                        With NewFont
+                        With objFont
 
                             SaveOption(Key, "FontName", .Name)
                             SaveOption(Key, "FontSize", .Size)
@@ -865,19 +862,19 @@ Class clsOptions
     ''' Joins the elements with the delimiter and removes one trailing delimiter. For example,
     ''' {"Options", "Fonts"} gives "Options/Fonts".
     ''' </summary>
-    Private Function Combine(ByVal oVvArray As Object, ByVal strVvDelimiter As String) As String
+    Private Function Combine(ByVal aParts As Object, ByVal strDelimiter As String) As String
 
-        Dim strVvResult As String = ""
+        Dim strResult As String = ""
         Dim i As Integer
 
-        For i = LBound(oVvArray) To UBound(oVvArray)
+        For i = LBound(aParts) To UBound(aParts)
 
-            strVvResult = strVvResult & oVvArray(i) & strVvDelimiter
+            strResult = strResult & aParts(i) & strDelimiter
 
         Next
 
         'Remove the delimiter from the end of the array elements result if the original last array element does not have a suffix equivalent to the delimiter.
-        Combine = CType(IIf(Right$(strVvResult, Len(strVvDelimiter)) = strVvDelimiter, Left$(strVvResult, Len(strVvResult) - Len(strVvDelimiter)), strVvResult), String)
+        Combine = CType(IIf(Right$(strResult, Len(strDelimiter)) = strDelimiter, Left$(strResult, Len(strResult) - Len(strDelimiter)), strResult), String)
 
     End Function
 
@@ -889,8 +886,6 @@ Class clsOptions
     ''' written to disk here; SaveOptions does that.
     ''' </summary>
     Friend Sub SaveOption(ByRef Key As String, ByRef Keyword As String, ByRef Value As Object)
-
-        Dim szProcName As String = ""
 
         Try
 
@@ -1029,8 +1024,6 @@ Class clsOptions
     ''' the file is missing or any error occurs, and profiles added before the error are kept.
     ''' </summary>
     Friend Function LoadTagPreferences(ByVal RestoreRegistration As Boolean) As Boolean
-
-        Dim szProcName As String = ""
 
         Try
 
@@ -1219,7 +1212,7 @@ Class clsOptions
                     .General.PrintComments = LoadOption(Key, "PrintComments", True)
                     .General.PrintGeneratedCode = LoadOption(Key, "PrintGeneratedCode", False)
                     .General.OutputMyProjectItems = LoadOption(Key, "OutputMyProjectItems", True)
-                    .General.PrintProcedureIndex = CType(LoadOption(Key, "PrintProcedureIndex", 2), enPrintProcedureIndex)
+                    .General.PrintProcedureIndex = CType(LoadOption(Key, "PrintProcedureIndex", enPrintProcedureIndex.pxa_END_OF_PROJECT), enPrintProcedureIndex)
                     .General.PrintTOC = LoadOption(Key, "PrintTOC", True)
                     .General.PrintWhat = CType(LoadOption(Key, "PrintWhat", enPrintWhat.pwCurrentNamespace), enPrintWhat)
                     .General.WatermarkBitmapFile = LoadOption(Key, "WatermarkBitmapFile", "")
@@ -1494,7 +1487,7 @@ Class clsOptions
 
     End Function
 
-#Region "Readonly Properties "
+#Region "Text Editor Properties "
 
     ''' <summary>
     ''' Getters return the value cached by LoadOptions. Setters write to the IDE and to the cache.
@@ -2244,11 +2237,10 @@ Class clsOptions
         Dim ProcName As String = ""
 
         Dim FontNode As Xml.XmlNode
-        Dim VisualStudioFonts As Xml.XmlNodeList ' The fonts and colors from Visual Studio
+        Dim FontNodes As Xml.XmlNodeList ' The fonts and colors from options.xml
         Dim VSNETcodePrintFontCategory As String
         Dim ASPNETfont As Boolean
 
-        Dim FontsAndColorsProperty As EnvDTE.Property
         Dim FontsAndColorsItemsProperty As EnvDTE.Property
 
         Dim Bold As String
@@ -2266,20 +2258,17 @@ Class clsOptions
 
         Try
 
-            g_objTrace.SetContext(COMPONENT_NAME, "LoadFont", "")
+            g_objTrace.SetContext(COMPONENT_NAME, "LoadFonts", "")
 
             Properties = g_objDTE.Properties("FontsAndColors", "TextEditor")
 
             FontsAndColorsItemsProperty = Properties.Item("FontsAndColorsItems")
 
-            VisualStudioFonts = g_xmlOptions.SelectNodes("Options/Fonts/Font")
+            FontNodes = g_xmlOptions.SelectNodes("Options/Fonts/Font")
 
             g_objOptions.Fonts.RemoveAll()
 
-            For Each FontNode In VisualStudioFonts
-
-                FontsAndColorsProperty = _
-                    g_objDTE.Properties("FontsAndColors", "TextEditor").Item("FontsAndColorsItems")
+            For Each FontNode In FontNodes
 
                 VSNETcodePrintFontCategory = FontNode.Attributes.GetNamedItem("Name").Value
                 FontId = CInt(FontNode.Attributes.GetNamedItem("Id").Value)
@@ -2300,7 +2289,7 @@ Class clsOptions
                 ' IndividuallySet counts only for "1".
                 g_objOptions.Fonts.Add(VSNETcodePrintFontCategory.Replace(" ", "_"), _
                  FontId, DisplayName, FontName, Integer.Parse(FontSize), Foreground, Background, _
-                  Bold <> "0", Italic <> "0", Underline <> "0", IndividuallySet = "1", ASPNETfont = CBool("1"))
+                  Bold <> "0", Italic <> "0", Underline <> "0", IndividuallySet = "1", ASPNETfont)
 
             Next
 
