@@ -23,10 +23,6 @@ Public Class tocEntry
 End Class
 
 Public Class clsTOC
-    ''' <summary>
-    ''' This evaluates to 720.
-    ''' </summary>
-    Const PAGES_COLUMN_WIDTH As Double = 90 * 8
     Private COMPONENT_NAME As String = "clsOutputTableOfContents"
     ''' <summary>
     ''' The list is keyed by tocEntry.Path. Its indexer returns Nothing for a missing key, so the
@@ -71,10 +67,7 @@ Public Class clsTOC
     ''' parent links.
     ''' </summary>
     Private Sub CheckTOCParents(ByVal ndx As TreeNode, ByVal ro As RenderObject)
-        Dim strErrorMessage As String = ""
         Dim msg As String = ""
-        Dim FilesNamespace As String = ""
-        Dim ParentFilename As String = ""
         Dim ThisNode As NodeTag
         Dim Project As EnvDTE.Project
         Dim projItem As EnvDTE.ProjectItem
@@ -91,7 +84,6 @@ Public Class clsTOC
             If Not tocEntry Is Nothing Then
                 If tocEntry.RenderedObject Is Nothing Then
                     tocEntry.RenderedObject = ro
-                    m_tocEntries.Item(Solution.FullName) = tocEntry
                 End If
             End If
         ElseIf TypeOf ThisNode.Item Is EnvDTE.Project Then
@@ -101,23 +93,15 @@ Public Class clsTOC
             If Not tocEntry Is Nothing Then
                 If tocEntry.RenderedObject Is Nothing Then
                     tocEntry.RenderedObject = ro
-                    m_tocEntries.Item(Project.UniqueName) = tocEntry
                 End If
             End If
         ElseIf TypeOf ThisNode.Item Is EnvDTE.ProjectItem _
-        And Not ndx.ImageIndex = 9 Then
+        And Not ndx.ImageIndex = frmSolutionLoader.IMAGE_OTHER Then
             Dim strKey As String
             msg = "Processing a ProjectItem node"
             Try
                 projItem = CType(ThisNode.Item, EnvDTE.ProjectItem)
                 Project = projItem.ContainingProject
-                Solution = Project.DTE.Solution
-
-                Try
-                    FilesNamespace = Project.Properties.Item("RootNamespace").Value.ToString
-                Catch exf As Exception
-                    FilesNamespace = ""
-                End Try
 
                 ' This key must match the one built in OutputTocNode. Folders use "<project
                 ' UniqueName>.<folder name>". Files replace dots with tabs first, then backslashes
@@ -149,7 +133,6 @@ Public Class clsTOC
                 Else
                     If tocEntry.RenderedObject Is Nothing Then
                         tocEntry.RenderedObject = ro
-                        m_tocEntries.Item(strKey) = tocEntry
                     End If
                 End If
             Catch exProcessing As Exception
@@ -176,41 +159,21 @@ Public Class clsTOC
 
         Const VS_FILE_KIND_FOLDER As String = "{66A26722-8FB5-11D2-AA7E-00C04F688DDE}"
 
-        Dim new_col As Integer
         Dim sb As New StringBuilder
-        Dim myProjectItem As ProjectItem
         Dim myParameters As String
-        Dim myNamespaceName As String = ""
-        Dim myFileKey As String = ""
         Dim myCodeElement As CodeElement = Nothing
         Dim ProjectsNamespace As String = ""
-        Dim FilesNamespace As String = ""
-        Dim ParentFilename As String = ""
         Dim NodeInfo As NodeTag
         Dim FullyQualifiedName As String
-        Dim ImageElement As CodeElement
         Dim myCodeFunction As CodeFunction
         Dim myParameter As CodeParameter
-        Dim myProjectProperty As EnvDTE.Property
-        Dim RenderedObject As RenderObject
-        Dim nodeNewSibling As TreeNode
+        Dim ndxAncestor As TreeNode
         Dim nOutlineIndex As Integer
-        Dim lastindex As Integer
 
         Try
             g_objTrace.SetContext(COMPONENT_NAME, "OutputTocNode", "")
-            sb = New StringBuilder
-            new_col = 1
-            Dim nText As String
-            Dim lines() As String
-            Dim line As String
-            Dim fComment As Boolean = False
             FullyQualifiedName = ""
-            ParentFilename = ""
-            ImageElement = Nothing
             myTocEntry = Nothing
-            Dim myFont, sfont As clsFont
-            myFont = g_objOptions.Fonts.Font(enFONTS.TABLE_OF_CONTENTS)
             ' This is cleared per node. g_CurrentProject and g_CurrentSolution are not cleared, so
             ' they carry over from earlier nodes.
             g_CurrentProjectItem = Nothing
@@ -242,7 +205,7 @@ Public Class clsTOC
                     myTocEntry.Render = True
                 End If
             ElseIf TypeOf NodeInfo.Item Is EnvDTE.ProjectItem _
-            And Not ndx.ImageIndex = 9 Then
+            And Not ndx.ImageIndex = frmSolutionLoader.IMAGE_OTHER Then
 
                 msg = "Processing a ProjectItem node"
 
@@ -251,7 +214,6 @@ Public Class clsTOC
                     g_CurrentProject = g_CurrentProjectItem.ContainingProject
                     g_CurrentSolution = g_CurrentProject.DTE.Solution
 
-                    ParentFilename = Before(g_CurrentProject.FullName, g_CurrentProject.UniqueName)
                     Try
                         ProjectsNamespace = g_CurrentProject.Properties.Item("RootNamespace").Value.ToString
                     Catch exp As Exception
@@ -337,18 +299,16 @@ Public Class clsTOC
                         myTocEntry.Render = True
                     End If
                 End If
-            ElseIf Not ndx.ImageIndex = 9 Then
+            ElseIf Not ndx.ImageIndex = frmSolutionLoader.IMAGE_OTHER Then
                 msg = "Processing a Namespace, Module or Class node"
                 myCodeElement = CType(NodeInfo.Item, EnvDTE.CodeElement)
                 g_CurrentProjectItem = myCodeElement.ProjectItem
-                myCodeElement = CType(NodeInfo.Item, EnvDTE.CodeElement)
 
                 Try
                     ' This uses g_CurrentProject as left by an earlier node. It relies on the
                     ' project or project item above this element having been visited first in
                     ' pre-order.
-                    myProjectProperty = g_CurrentProject.Properties.Item("RootNamespace")
-                    ProjectsNamespace = myProjectProperty.Value.ToString
+                    ProjectsNamespace = g_CurrentProject.Properties.Item("RootNamespace").Value.ToString
                 Catch exp As Exception
                     ProjectsNamespace = ""
                 End Try
@@ -381,12 +341,12 @@ Public Class clsTOC
                     ' A listed node marks its parent and every node above it. They were visited
                     ' earlier, so this overrides their own result: the second pass then reaches
                     ' this node even below a class or folder that has no line of its own.
-                    nodeNewSibling = ndx.Parent
-                    While Not nodeNewSibling Is Nothing
-                        NodeInfo = CType(nodeNewSibling.Tag, NodeTag)
+                    ndxAncestor = ndx.Parent
+                    While Not ndxAncestor Is Nothing
+                        NodeInfo = CType(ndxAncestor.Tag, NodeTag)
                         NodeInfo.SelectForTOC = True
-                        nodeNewSibling.Tag = NodeInfo
-                        nodeNewSibling = nodeNewSibling.Parent
+                        ndxAncestor.Tag = NodeInfo
+                        ndxAncestor = ndxAncestor.Parent
                     End While
                 End If
 
@@ -562,21 +522,18 @@ Public Class clsTOC
         Dim strErrorMessage As String = ""
         Try
             g_objTrace.SetContext(COMPONENT_NAME, "CreateTOC", "")
-            Dim msg As String = ""
             Dim I As Integer
             Dim myOutline As OutlineNode
-            Dim oldfont, sfont As clsFont
-            Dim frmSolutioLoader As frmSolutionLoader = New frmSolutionLoader
-            Dim DisplayName As String = ""
+            Dim sfont As clsFont
+            Dim frmLoader As frmSolutionLoader = New frmSolutionLoader
             Dim trwSolution As TreeView
-            sfont = g_objOptions.Fonts.Font(enFONTS.PAGE_HEADER)
             OutputCanvas.SetPageHeaderFooter("Table of Contents|" & GetMacroValue("{Solution Name}") & "|Table of Contents", Now.ToString _
                                              & "|~~~[PageNo~~~] of ~~~[PageCount~~~]|" _
                                              & GetMacroValue("{Solution Name}"), g_objOptions.Style(enSTYLES.PAGE_HEADER, False), 0, False, True)
             m_PrintDocument = objPrintDocument
-            trwSolution = frmSolutioLoader.trwSolution
+            trwSolution = frmLoader.trwSolution
 
-            With frmSolutioLoader
+            With frmLoader
                 .LoadSolution(g_objDTE.Solution, trwSolution, True, frmPreview)
 
                 Dim ndxSolution As TreeNode = trwSolution.Nodes.Item(0)
@@ -610,7 +567,7 @@ Public Class clsTOC
                 OutputTocNode(myOutline, trwSolution, ndxSolution, ndxSolution.Checked, I, False)
 
             End With
-            frmSolutioLoader.Dispose()
+            frmLoader.Dispose()
         Catch ex As Exception
             ShowError(ex, strErrorMessage)
         End Try
