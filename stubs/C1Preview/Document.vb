@@ -96,11 +96,6 @@ Namespace C1.C1Preview
             Return 0
         End Function
 
-        ''' <summary>Paints page pageIndex (0-based) in points from the Graphics' origin.</summary>
-        Public Sub Draw(ByVal g As Graphics, ByVal pageIndex As Integer)
-            DrawPage(g, pageIndex, 0, 0, 0)
-        End Sub
-
         Friend Shared ReadOnly OnMono As Boolean = Type.GetType("Mono.Runtime") IsNot Nothing
 
         ''' <summary>

@@ -84,7 +84,7 @@ Namespace C1.C1Preview
 
         Private Function BoxCss(ByVal doc As C1PrintDocument, ByVal ro As RenderObject, ByVal pageBreak As Boolean) As String
             Dim b As New StringBuilder()
-            If pageBreak OrElse ro.BreakBefore = BreakEnum.Page Then b.Append("page-break-before:always;")
+            If pageBreak Then b.Append("page-break-before:always;")
             Dim p As StylePadding = ro.Style.Padding
             Dim t As Single = Units.ToPoints(p.Top, doc.DefaultUnit), l As Single = Units.ToPoints(p.Left, doc.DefaultUnit)
             Dim r As Single = Units.ToPoints(p.Right, doc.DefaultUnit), bt As Single = Units.ToPoints(p.Bottom, doc.DefaultUnit)
@@ -345,7 +345,7 @@ Namespace C1.C1Preview
             Dim st As Style = ro.Style
             Dim canvas = TryCast(ro, S1PrintPreviewControl.S1RenderCanvas)
             ' The first object of the document needs no break.
-            If (ro.BreakBefore = BreakEnum.Page OrElse (canvas IsNot Nothing AndAlso canvas.NewPage)) AndAlso b.Length > 0 Then b.AppendLine("\page")
+            If canvas IsNot Nothing AndAlso canvas.NewPage AndAlso b.Length > 0 Then b.AppendLine("\page")
             Dim pad As StylePadding = st.Padding
             indentTw += w.Tw(pad.Left)
             Dim padTop As Integer = w.Tw(pad.Top), padBottom As Integer = w.Tw(pad.Bottom)

@@ -190,17 +190,12 @@ Namespace S1PrintPreviewControl
             End Get
             Set(ByVal value As S1PrintDocument)
                 m_Document = If(value, New S1PrintDocument())
-                ShowDocument(False)
+                ShowDocument()
             End Set
         End Property
 
-        ''' <summary>Generates the document again and shows its pages.</summary>
-        Public Sub RefreshPreview()
-            ShowDocument(True)
-        End Sub
-
-        Private Sub ShowDocument(ByVal regenerate As Boolean)
-            If regenerate OrElse Not m_Document.Generated Then m_Document.Generate()
+        Private Sub ShowDocument()
+            If Not m_Document.Generated Then m_Document.Generate()
             Dim pd As New PagePrintDocument(m_Document, True)
             pd.ApplyDefaults()
             Dim old As PrintDocument = m_Preview.Document

@@ -10,7 +10,6 @@ Namespace C1.C1Preview
 
         Private ReadOnly m_Style As New Style()
         Private m_Children As RenderObjectCollection
-        Private m_Parent As RenderObject
 
         Public ReadOnly Property Style As Style
             Get
@@ -25,16 +24,7 @@ Namespace C1.C1Preview
             End Get
         End Property
 
-        Public Property BreakBefore As BreakEnum = BreakEnum.None
-
-        Public ReadOnly Property Parent As RenderObject
-            Get
-                Return m_Parent
-            End Get
-        End Property
-
         Friend Sub SetParent(ByVal parent As RenderObject)
-            m_Parent = parent
             If m_Style.Parent Is Nothing AndAlso parent IsNot Nothing Then m_Style.Parent = parent.Style
         End Sub
 
@@ -44,9 +34,8 @@ Namespace C1.C1Preview
             End Get
         End Property
 
-        ''' <summary>Page break, anchor, padding, then the content.</summary>
+        ''' <summary>Anchor, padding, then the content.</summary>
         Friend Sub DoLayout(ByVal ctx As LayoutContext, ByVal indentLeft As Single, ByVal indentRight As Single)
-            If BreakBefore = BreakEnum.Page Then ctx.BreakPage()
             ctx.Anchor(Me)
             Dim pad As StylePadding = m_Style.Padding
             ctx.Skip(ctx.ToPoints(pad.Top))
@@ -113,13 +102,6 @@ Namespace C1.C1Preview
         Inherits RenderObject
 
         Public Property Text As String = ""
-
-        Public Sub New()
-        End Sub
-
-        Public Sub New(ByVal text As String)
-            Me.Text = text
-        End Sub
 
         ''' <summary>The given style becomes this object's Style.Parent.</summary>
         Public Sub New(ByVal text As String, ByVal style As Style)
@@ -230,7 +212,6 @@ Namespace C1.C1Preview
     Public Class OutlineNode
         Private ReadOnly m_Children As New OutlineNodeCollection()
         Public Property Text As String
-        Public Property RenderObject As RenderObject
         Public ReadOnly Property Children As OutlineNodeCollection
             Get
                 Return m_Children
@@ -245,7 +226,6 @@ Namespace C1.C1Preview
         Public Function Add(ByVal text As String, ByVal ro As RenderObject) As Integer
             Dim n As New OutlineNode()
             n.Text = text
-            n.RenderObject = ro
             m_List.Add(n)
             Return m_List.Count - 1
         End Function

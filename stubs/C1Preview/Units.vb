@@ -15,12 +15,6 @@ Namespace C1.C1Preview
         Document
     End Enum
 
-    ''' <summary>Whether a render object starts a new page.</summary>
-    Public Enum BreakEnum
-        None
-        Page
-    End Enum
-
     ''' <summary>Unit strings ("2mm", "0.125in", "10pt", "1cm", "1440tw") to points.</summary>
     Friend Module Units
 

@@ -75,8 +75,6 @@ Public Class HostCommandBar
     Inherits StandIn
 
     Friend ReadOnly Root As HostCommandBars
-    ''' <summary>The popup this bar belongs to, if any.</summary>
-    Friend ReadOnly OwnerPopup As HostPopup
     Private m_Name As String
     Private m_Position As MsoBarPosition
     Private m_Visible As Boolean = True
@@ -95,7 +93,6 @@ Public Class HostCommandBar
         Me.Root = root
         m_Name = name
         m_Position = position
-        OwnerPopup = owner
         If owner IsNot Nothing Then Type = MsoBarType.msoBarTypePopup
         Controls = New HostCommandBarControls(Me)
     End Sub
@@ -367,13 +364,6 @@ Public MustInherit Class HostControl
         End Get
     End Property
 
-    ''' <summary>True while the control is on a bar.</summary>
-    Public ReadOnly Property IsOnBar As Boolean
-        Get
-            Return Bar IsNot Nothing AndAlso Bar.Controls.List.Contains(Me)
-        End Get
-    End Property
-
     Public Sub Delete(Optional Temporary As Object = Nothing)
         If Bar Is Nothing Then Return
         Dim root As HostCommandBars = Bar.Root
@@ -563,12 +553,6 @@ Public Class HostComboBox
     Public Sub [Select](index As Integer)
         m_ListIndex = index
         m_Text = If(index >= 1 AndAlso index <= Items.Count, Items(index - 1), "")
-        RaiseComEvent("Change", Proxy())
-    End Sub
-
-    ''' <summary>The user types a text: sets Text and raises Change.</summary>
-    Public Sub SelectText(text As String)
-        Me.Text = text
         RaiseComEvent("Change", Proxy())
     End Sub
 End Class

@@ -21,7 +21,6 @@ Public Class HostForm
     Private m_Building As Boolean
     Private m_Closing As Boolean
     Private m_EditorDoc As HostDocument
-    Private m_EditorText As String = ""
 
     ''' <summary>Commands run one after the other once the window is shown.</summary>
     Public Property StartCommands As New List(Of String)
@@ -357,11 +356,9 @@ Public Class HostForm
         m_Building = True
         Try
             If doc Is Nothing Then
-                m_EditorText = ""
                 m_Editor.Text = ""
             Else
-                m_EditorText = String.Join(vbLf, doc.Buffer.Lines)
-                m_Editor.Text = m_EditorText
+                m_Editor.Text = String.Join(vbLf, doc.Buffer.Lines)
                 Dim sel As HostTextSelection = doc.Selection
                 Dim a As Integer = IndexOf(sel.TopPoint.Line, sel.TopPoint.LineCharOffset)
                 Dim b As Integer = IndexOf(sel.BottomPoint.Line, sel.BottomPoint.LineCharOffset)

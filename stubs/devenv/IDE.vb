@@ -84,7 +84,7 @@ Public Class IDE
     Friend Function DocumentFor(path As String) As HostDocument
         Dim full As String = System.IO.Path.GetFullPath(path)
         Dim item As HostProjectItem = m_Host.Solution.FindItemByPath(full)
-        If item IsNot Nothing Then Return item.TextOf()
+        If item IsNot Nothing Then Return item.GetDocument()
         Dim doc As HostDocument = Nothing
         If Not m_LooseDocuments.TryGetValue(full, doc) Then
             If Not System.IO.File.Exists(full) Then Throw New System.IO.FileNotFoundException("No such file.", full)

@@ -593,7 +593,7 @@ Public Class HostProjectItem
     Public Const KIND_FILE As String = "{6BB5F8EE-4483-11D3-8BCF-00C04F8EC28C}"
     Public Const KIND_FOLDER As String = "{6BB5F8EF-4483-11D3-8BCF-00C04F8EC28C}"
 
-    Friend ReadOnly Collection_ As HostProjectItems
+    Private ReadOnly m_Collection As HostProjectItems
     Friend ReadOnly Children As HostProjectItems
     Private ReadOnly m_IsFolder As Boolean
     Private m_Document As HostDocument
@@ -605,7 +605,7 @@ Public Class HostProjectItem
     End Function
 
     Friend Sub New(collection As HostProjectItems, name As String, path As String, isFolder As Boolean)
-        Collection_ = collection
+        m_Collection = collection
         Me.Name = name
         Me.Path = path
         m_IsFolder = isFolder
@@ -649,19 +649,19 @@ Public Class HostProjectItem
 
     Public ReadOnly Property Collection As HostProjectItems
         Get
-            Return Collection_
+            Return m_Collection
         End Get
     End Property
 
     Public ReadOnly Property ContainingProject As HostProject
         Get
-            Return Collection_.Project
+            Return m_Collection.Project
         End Get
     End Property
 
     Public ReadOnly Property DTE As HostDTE
         Get
-            Return Collection_.Project.DTE
+            Return m_Collection.Project.DTE
         End Get
     End Property
 
@@ -684,13 +684,13 @@ Public Class HostProjectItem
             If m_IsFolder Then Return Nothing
             Dim lang As String = HostDocument.LanguageOf(Path)
             If lang <> "Basic" AndAlso lang <> "CSharp" Then Return Nothing
-            If m_CodeModel Is Nothing Then m_CodeModel = New HostFileCodeModel(TextOf(), Me)
+            If m_CodeModel Is Nothing Then m_CodeModel = New HostFileCodeModel(GetDocument(), Me)
             Return m_CodeModel
         End Get
     End Property
 
     ''' <summary>The document behind the file, open or not.</summary>
-    Friend Function TextOf() As HostDocument
+    Friend Function GetDocument() As HostDocument
         If m_Document Is Nothing Then m_Document = New HostDocument(DTE, Path, Me)
         Return m_Document
     End Function
@@ -712,7 +712,7 @@ Public Class HostProjectItem
     ''' <summary>Opens the file in the editor (not made the active document).</summary>
     Public Function Open(Optional ViewKind As String = "") As HostWindow
         If m_IsFolder Then Throw New InvalidOperationException("A folder cannot be opened.")
-        Dim doc As HostDocument = TextOf()
+        Dim doc As HostDocument = GetDocument()
         doc.IsOpen = True
         Return New HostWindow(DTE.Windows, doc.Name, doc)
     End Function
